@@ -1,0 +1,16 @@
+namespace SentProveedor.My
+{
+    /// <summary>
+    /// Application object for the VisualBasic application-services model; adds nothing beyond the
+    /// base class.
+    /// </summary>
+    [global::System.CodeDom.Compiler.GeneratedCodeAttribute("MyTemplate", "11.0.0.0")]
+    [global::System.ComponentModel.EditorBrowsableAttribute(global::System.ComponentModel.EditorBrowsableState.Never)]
+    internal class MyApplication : global::Microsoft.VisualBasic.ApplicationServices.ApplicationBase
+    {
+        public MyApplication() : 
+                base()
+        {
+        }
+    }
+}
