@@ -23,7 +23,7 @@ Public Class ActualizaRed
 
     Dim mThreadFic As Thread 'Declaracion de Hilo
 
-    Private Sub ActualizaRed_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub ActualizaRed_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
       
         Try
