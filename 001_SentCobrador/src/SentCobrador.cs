@@ -3,7 +3,6 @@ namespace SentCobrador {
     using System.Data;
     using System.Data.SqlClient;
 
-    using Funcion;
     using VelneLin;
     using BD;
     

@@ -290,7 +290,7 @@ Partial Public Class Informes
             " INNER JOIN PRODUCTOS  P ON P.CODPRODUCTO = DCP.CODPRODUCTO " & _
             " INNER JOIN DESCUENTOPRODUCTO D ON D.CODDESCUENTO  = DCP.CODDESCUENTO " & _
             " WHERE P.CODEMPRESA = " & Me.empCodigo & " " & _
-            " ORDER BY " & orden & ""
+            " ORDER BY " & If(orden = "", "ORDENCLIENTE, ORDENPRODUCTO", orden)
 
         Try
             Me.ds.ReadXml(Me.direccion)

@@ -486,7 +486,7 @@ Partial Public Class Informes
                 Dim monedadescripcion As String = table.Rows(0)("DESMONEDA")
                 ' Amount in words comes from the rounded grand total, prefixed with the currency
                 ' description.
-                row("Campo9") = monedadescripcion & " " & Funcion.Funcion.NumeroaLetras(Math.Round(totalcosto, candecimales))
+                row("Campo9") = monedadescripcion & " " & Global.Funcion.Funcion.NumeroaLetras(Math.Round(totalcosto, candecimales))
                 row("Campo10") = presupuestos
                 ds.Tables("Detalle").Rows.Add(row)
 

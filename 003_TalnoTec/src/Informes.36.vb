@@ -75,7 +75,7 @@ Partial Public Class Informes
                 sql = sql & "  NUMRUBRO " & orden & " "
             End If
         ElseIf cortefamilia = 0 And cortelinea = 0 And corterubro = 0 Then
-            sql = sql & orden & " "
+            sql = sql & If(orden = "", "ORDENCODIGO", orden) & " "
         End If
 
         Try

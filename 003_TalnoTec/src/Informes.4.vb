@@ -405,7 +405,7 @@ Partial Public Class Informes
 
                 ' The total in words uses the same rounded grand total as Numero9, prefixed by the
                 ' currency name.
-                row("Campo9") = DesMoneda & " " & Funcion.Funcion.NumeroaLetras(Math.Round(subtotalGrav, candecimales))
+                row("Campo9") = DesMoneda & " " & Global.Funcion.Funcion.NumeroaLetras(Math.Round(subtotalGrav, candecimales))
                 row("Campo10") = presupuestos
                 ds.Tables("Detalle").Rows.Add(row)
 

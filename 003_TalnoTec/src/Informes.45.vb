@@ -164,7 +164,7 @@ Partial Public Class Informes
 
                 For fila = 0 To detdetalle.Rows.Count - 1
                     cantidad = detdetalle.Rows(fila)("CANTIDAD")
-                    For c = 1 To cantidad
+                    For c As Long = 1 To cantidad
                         row = dsEtiqueta.Tables("Detalle").NewRow
                         descripcion = detdetalle.Rows(fila)("DESCRIPCION")
 
@@ -209,7 +209,7 @@ Partial Public Class Informes
 
                 For fila = 0 To detCompra.Rows.Count - 1
                     cantidad = detCompra.Rows(fila)("CANTIDAD")
-                    For c = 1 To cantidad
+                    For c As Long = 1 To cantidad
                         row = dsEtiqueta.Tables("Detalle").NewRow
                         descripcion = detCompra.Rows(fila)("DESCRIPCION")
 

@@ -217,7 +217,7 @@ Partial Public Class Informes
 
                 ' The words spell the same rounded total as Numero9, prefixed by the currency
                 ' name.
-                row("Campo9") = moneda & " " & Funcion.Funcion.NumeroaLetras(Math.Round(montoGravada5sumado, candecimales))
+                row("Campo9") = moneda & " " & Global.Funcion.Funcion.NumeroaLetras(Math.Round(montoGravada5sumado, candecimales))
                 ds.Tables("Detalle").Rows.Add(row)
 
             Next

@@ -338,7 +338,7 @@ Partial Public Class Informes
 
                 ' The words text is built from the same rounded total shown in Numero9, prefixed
                 ' by the currency name.
-                row("Campo9") = desmoneda & " " & NumeroaLetras(Math.Round(total, candecimales))
+                row("Campo9") = desmoneda & " " & Global.Funcion.Funcion.NumeroaLetras(Math.Round(total, candecimales))
 
                 ds.Tables("Detalle").Rows.Add(row)
 

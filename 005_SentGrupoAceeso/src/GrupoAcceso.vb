@@ -80,7 +80,7 @@ Public Class GrupoAcceso
             ' The audit row is written through the same command, so it shares the delete's
             ' transaction. If auditing fails, the delete is rolled back too.
             VelneLin.InsertarTabla("Grupo de Usuarios", codigo, "Grupo: " & desGrupo, _
-                                                                    tipoAuditoria.Eliminar, tipoTablaAuditoria.Cabecera, tipoEjecucionAuditoria.desktop, USUGRA, _
+                                                                    0, 0, 1, USUGRA, _
                                                                     1, cmd)
             myTrans.Commit()
             Return True

@@ -11,7 +11,7 @@ Public Class MDISecuridad2
     ''' Keeps at most one child per form Name. A second request brings the open child to the front
     ''' instead of opening another.
     ''' </summary>
-    Sub AbreForm(ByVal formulario As MetroFramework.Forms.MetroForm)
+    Sub AbreForm(ByVal formulario As Form)
         'Abrimos el formulario si este no existe
         'Declaramos un form temporal
         Dim p As Form
@@ -32,7 +32,7 @@ Public Class MDISecuridad2
             End If
         Next
         'Si el formulario no esta abierto entonces lo abrimos
-        formulario.Style = Me.Style
+        If TypeOf formulario Is MetroFramework.Forms.MetroForm Then CType(formulario, MetroFramework.Forms.MetroForm).Style = Me.Style
         ' The child takes the parent's colour style and icon before it is shown.
         formulario.Icon = Me.Icon
         ' MdiParent must be set before Show, or the form opens as a separate top-level window.

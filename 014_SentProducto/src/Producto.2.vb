@@ -8,21 +8,7 @@ Imports System.Resources
 ''' Writes products and per-branch stock. Each public method opens its own connection and
 ''' transaction and returns True only after commit.
 ''' </summary>
-Public Class Producto
-    Private funcion As New Funcion.Funcion
-    Private auditoria As New VelneLin.Auditoria
-    Private ser As New BD.ABD
-    Private sqlc As New SqlClient.SqlConnection
-    Private cmd As New SqlCommand
-    Private myTrans As SqlTransaction
-    Private sql As String
-    Private dtCodigo As New DataTable("CODIGO")
-    Private dtDescripcion As New DataTable("DESCRIPCION")
-    Private dr As SqlDataReader
-    Private da As SqlDataAdapter
-    Private file As FileStream
-    Private datos() As Byte
-    Private i As Integer
+Partial Public Class Producto
 
     ''' <summary>
     ''' Inserts a product with a generated code, sets or clears its picture, and audits the insert.
@@ -33,9 +19,7 @@ Public Class Producto
                     ByVal cuentaMercaderia As String, ByVal cuentaVenta As String, ByVal cuentaCosto As String, ByVal desProducto As String, ByVal fechaIngreso As String, ByVal productoActivo As Integer, ByVal ultimoCosto As String, ByVal costoAnterior As String, ByVal porcenComi As String, ByVal stockMinimo As String, _
                     ByVal stockMaximo As String, ByVal ordenListaPrecio As String, ByVal numFamilia As String, ByVal numLinea As String, ByVal numRubro As String, ByVal paquete As String, ByVal cantidad As String, ByVal porcentajecantidad As String, ByVal observacion As String, ByVal codigoultimo As String, ByVal codUsuario As Long, ByVal codEmpresa As Long, Optional ByVal direccionImagen As String = "") As Boolean
         Dim codigo As Long
-        ' A value of -1 is stored as 0 and every other value as 1. Modificar maps these
-        ' differently.
-        If productoActivo = -1 Then productoActivo = 0 Else productoActivo = 1
+        If productoActivo = -1 Then productoActivo = 1
 
         ' With Option Strict Off, this compares the string as a number. "0" maps to the "NULL"
         ' marker that ValorSql turns into a database null. Text that is not numeric, including "",

@@ -10,7 +10,7 @@ Imports Funcion.Funcion
 ''' same instance must not overlap. Each method sets the command's connection and text before it
 ''' runs.
 ''' </summary>
-Public Class Producto
+Partial Public Class Producto
     Dim funcion As New Funcion.Funcion
     Dim auditoria As New VelneLin.Auditoria
     Dim ser As New BD.ABD

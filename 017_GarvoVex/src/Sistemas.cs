@@ -63,9 +63,7 @@ namespace GarvoVex
 
                 cmd.CommandText = sql;
                 cmd.Parameters.AddWithValue("@NUMSISTEMAS", NUMSISTEMAS ?? "");
-                // The description is stored with a leading CRLF; DsRecorrerDescripcion applies
-                // only RTRIM, so that prefix comes back on read.
-                cmd.Parameters.AddWithValue("@DESSISTEMAS", Constants.vbCrLf + DESSISTEMAS);
+                cmd.Parameters.AddWithValue("@DESSISTEMAS", DESSISTEMAS ?? "");
                 cmd.Parameters.AddWithValue("@VERSION", nroVersion ?? "");
                 cmd.ExecuteNonQuery();
                 myTrans.Commit();

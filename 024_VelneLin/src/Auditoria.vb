@@ -432,6 +432,38 @@ Public Class Auditoria
         Return dtModuloUsuario
     End Function
 
+    Public Function DsRecorrerModuloGrupo(ByVal CodGrupo As Int64, ByVal CodSistema As Int64, ByVal codEmpresa As Int64) As DataTable
+        dtModuloUsuario.Rows.Clear()
+        ser.Abrir(sqlc)
+        sql = ""
+        sql = " SELECT MG.CODMODULO AS CODMODULO, " &
+            " CASE  WHEN  MG.[SELECT] = 0 THEN 'No' ELSE 'Si' END AS SELECTS, " &
+            " CASE WHEN MG.[INSERT] = 0 THEN 'No' ELSE 'Si'  END AS INSERTS, " &
+            " CASE WHEN  MG.[UPDATE] = 0 THEN 'No' ELSE 'Si' END AS UPDATES, " &
+            " CASE WHEN MG.[DELETE] = 0 THEN 'No' ELSE 'Si' END  AS DELETES, " &
+            " CASE WHEN MG.[PRINT] = 0 THEN 'No' ELSE 'Si'  END AS PRINTS, " &
+            " CASE WHEN MG.[LIMITECREDITO] = 0 THEN 'No' ELSE 'Si'END AS LIMITECREDITO, " &
+            " CASE WHEN MG.[DESC] = 0 THEN 'No'ELSE 'Si' END AS DESCUENTOS, " &
+            " CASE WHEN MG.VENCIDAS = 0 THEN 'No' ELSE 'Si' END AS VENCIDAS, " &
+            " CASE WHEN  MG.ANULAR = 0 THEN 'No' ELSE 'Si' END AS ANULAR, " &
+            " M.DESMODULO AS DESMODULO " &
+            " FROM MODULOS M, MODULOGRUPO MG " &
+            " WHERE M.CODSISTEMAS =        " & CodSistema & " " &
+            " AND  MG.CODMODULO = M.CODMODULO AND  MG.CODIGO_GRUPO =   " & CodGrupo & " AND  MG.CODEMPRESA =   " & codEmpresa & " " &
+            " ORDER BY DESMODULO "
+
+        Try
+            cmd.Connection = sqlc
+            cmd.CommandText = sql
+            da = New SqlDataAdapter(cmd)
+            da.Fill(dtModuloUsuario)
+        Catch ex As Exception
+        Finally
+            ser.Cerrar(sqlc)
+        End Try
+        Return dtModuloUsuario
+    End Function
+
     Public Function TerminarTransacciones(ByVal direccion As String) As Boolean
         If direccion.Trim.Length = 0 Then Return False
         dtSistema.Rows.Clear()
