@@ -244,7 +244,7 @@ Public Class SISTEMAS
         txtNroVersion.Text = ""
         Me.Label5.Text = MonthCalendar1.SelectionStart
         MonthCalendar1.SelectionStart = Date.Today
-        Me.DateTimePicker1.Text = Now().ToShortTimeString
+        Me.DateTimePicker1.Value = Date.Parse(Now().ToShortTimeString)
 
     End Sub
     Sub texto()

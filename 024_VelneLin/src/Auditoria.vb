@@ -469,7 +469,7 @@ Public Class Auditoria
         dtSistema.Rows.Clear()
         ser.Abrir(sqlc)
         sql = vbCrLf & " declare @IdTransaction sql_variant " & vbCrLf & " declare @TimeTransaction sql_variant " &
-            vbCrLf & " declare @TransId integer " & vbCrLf &
+            vbCrLf & " declare @TransId varchar(10) " & vbCrLf &
             " declare @OpenTranStatus table(ActiveTransaction varchar(25), " & vbCrLf &
             "							    Details sql_variant) " & vbCrLf &
             " insert into @OpenTranStatus exec ('DBCC OPENTRAN WITH TABLERESULTS, NO_INFOMSGS') " & vbCrLf &

@@ -42,7 +42,7 @@ Public Class Backup
 
     ''' <summary>
     ''' Restaura la base de datos de la conexión desde direccion, un .ONDABCK hecho por Backup
-    ''' (comprimido o no), reemplazándola. Se conecta a master para que la base quede libre.
+    ''' (comprimido o no), reemplazándola. Se conecta a master y cierra las demás sesiones de la base.
     ''' </summary>
     Public Function Restaurar(ByVal direccion As String) As Boolean
         Dim copia As String = Path.GetFullPath(direccion), temporal As String = Nothing
@@ -62,7 +62,9 @@ Public Class Backup
         Try
             Dim base As String = cnn.Database
             cnn.ChangeDatabase("master")
-            Ejecutar(cnn, "RESTORE DATABASE [" & base & "] FROM DISK = @ARCHIVO WITH REPLACE", copia)
+            Ejecutar(cnn, "ALTER DATABASE [" & base & "] SET SINGLE_USER WITH ROLLBACK IMMEDIATE " &
+                     "RESTORE DATABASE [" & base & "] FROM DISK = @ARCHIVO WITH REPLACE " &
+                     "ALTER DATABASE [" & base & "] SET MULTI_USER", copia)
             Return True
         Finally
             ser.Cerrar(cnn)

@@ -73,15 +73,22 @@ sealed class Sql
                     if (n != null)
                     {
                         active.Add(n);
-                        try { sb.Append(Special(n)); } finally { active.Remove(n); }
+                        try { Put(sb, Special(n)); } finally { active.Remove(n); }
                         i = n.LastTokenIndex; continue;
                     }
                 }
-                sb.Append(Tok(i));
+                Put(sb, Tok(i));
             }
         }
         finally { if (self != null) active.Remove(self); }
         return sb.ToString();
+    }
+
+    // SQL Server reads "=5AND" as 5 AND; PostgreSQL wants a space after the number.
+    static void Put(StringBuilder sb, string s)
+    {
+        if (sb.Length > 0 && s.Length > 0 && char.IsAsciiDigit(sb[^1]) && (char.IsLetter(s[0]) || s[0] == '_')) sb.Append(' ');
+        sb.Append(s);
     }
 
     bool NextIsParen(int i)

@@ -52,6 +52,21 @@ DO $$DECLARE s text; t text; f text; BEGIN
   END LOOP;
 END$$;
 
+-- '' (or blanks) read as a datetime is 1900-01-01, as in SQL Server (a UNION column, a comparison, an insert),
+-- and a time written with "a. m."/"p. m." (the es-PY designators) reads as AM/PM:
+-- the input function of timestamp becomes tsql.timestamp_in. An SQL function may not declare a cstring
+-- argument, so it is declared with text, its argument type is set afterwards, and so is its body.
+DO $$BEGIN
+  IF to_regprocedure('tsql.timestamp_in(cstring, oid, int4)') IS NULL THEN
+    CREATE FUNCTION tsql.timestamp_in(text, oid, int4) RETURNS timestamp LANGUAGE sql STABLE STRICT AS 'SELECT NULL::timestamp';
+    UPDATE pg_proc SET proargtypes = '2275 26 23' WHERE oid = 'tsql.timestamp_in(text, oid, int4)'::regprocedure;
+  END IF;
+  UPDATE pg_proc SET prosrc = $f$ SELECT CASE WHEN btrim(textin($1)) = '' THEN make_timestamp(1900, 1, 1, 0, 0, 0)
+    ELSE pg_catalog.timestamp_in(textout(regexp_replace(btrim(textin($1)) COLLATE "C", '([aApP])\. ?[mM]\.$', '\1M')), $2, $3) END $f$
+  WHERE oid = 'tsql.timestamp_in(cstring, oid, int4)'::regprocedure;
+  UPDATE pg_type SET typinput = 'tsql.timestamp_in(cstring, oid, int4)'::regprocedure WHERE oid = 'timestamp'::regtype;
+END$$;
+
 -- text of a value, with CONVERT styles for dates
 CREATE OR REPLACE FUNCTION tsql.totext(anyelement) RETURNS text LANGUAGE sql STABLE AS $$ SELECT $1::text $$;
 CREATE OR REPLACE FUNCTION tsql.totext(text) RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT $1 $$;

@@ -4,11 +4,57 @@ Imports System.ComponentModel
 
 Namespace vbWindowsUI
 
+    ''' <summary>
+    ''' A flat ComboBox. As in .NET, a DataSet can be its DataSource with members that name the
+    ''' table ("Table.NOMBRE"); Mono's ComboBox doesn't follow that path, so the table becomes the
+    ''' source and the members name its columns.
+    ''' </summary>
     Public Class FlatComboBox
         Inherits ComboBox
 
+        Private ajustando As Boolean
+
         Public Sub New()
             FlatStyle = FlatStyle.Flat
+        End Sub
+
+        Protected Overrides Sub OnDataSourceChanged(ByVal e As EventArgs)
+            Ajustar()
+            MyBase.OnDataSourceChanged(e)
+        End Sub
+
+        Protected Overrides Sub OnDisplayMemberChanged(ByVal e As EventArgs)
+            Ajustar()
+            MyBase.OnDisplayMemberChanged(e)
+        End Sub
+
+        Protected Overrides Sub OnValueMemberChanged(ByVal e As EventArgs)
+            Ajustar()
+            MyBase.OnValueMemberChanged(e)
+        End Sub
+
+        Private Sub Ajustar()
+            If ajustando Then Return
+            ajustando = True
+            Try
+                Dim ds As DataSet = TryCast(DataSource, DataSet)
+                If ds IsNot Nothing Then
+                    For Each miembro As String In New String() {DisplayMember, ValueMember}
+                        Dim punto As Integer = miembro.IndexOf("."c)
+                        If punto > 0 AndAlso ds.Tables.Contains(miembro.Substring(0, punto)) Then
+                            DataSource = ds.Tables(miembro.Substring(0, punto))
+                            Exit For
+                        End If
+                    Next
+                End If
+                Dim tabla As DataTable = TryCast(DataSource, DataTable)
+                If tabla IsNot Nothing Then
+                    If DisplayMember.StartsWith(tabla.TableName & ".") Then DisplayMember = DisplayMember.Substring(tabla.TableName.Length + 1)
+                    If ValueMember.StartsWith(tabla.TableName & ".") Then ValueMember = ValueMember.Substring(tabla.TableName.Length + 1)
+                End If
+            Finally
+                ajustando = False
+            End Try
         End Sub
     End Class
 
@@ -83,6 +129,13 @@ Namespace vbWindowsUI
             mIndex(menuItem) = index
         End Sub
 
+        ''' <summary>The image of the item; -1 for the copies Mono makes when it merges an MDI child's menu.</summary>
+        Private Function Indice(ByVal item As MenuItem) As Integer
+            Dim index As Integer
+            If mIndex.TryGetValue(item, index) Then Return index
+            Return -1
+        End Function
+
         Private Shared Function IsTopLevel(ByVal item As MenuItem) As Boolean
             Return TypeOf item.Parent Is MainMenu
         End Function
@@ -97,7 +150,7 @@ Namespace vbWindowsUI
             Dim font As Font = SystemInformation.MenuFont
             Dim textSize As SizeF = e.Graphics.MeasureString(item.Text.Replace("&", ""), font)
             If IsTopLevel(item) Then
-                e.ItemWidth = CInt(textSize.Width) + 16 + If(mIndex(item) >= 0, ImageWidth, 0)
+                e.ItemWidth = CInt(textSize.Width) + 16 + If(Indice(item) >= 0, ImageWidth, 0)
                 e.ItemHeight = SystemInformation.MenuHeight
             ElseIf item.Text = "-" Then
                 e.ItemWidth = ImageWidth
@@ -126,7 +179,7 @@ Namespace vbWindowsUI
             End If
 
             Dim textLeft As Integer = r.Left + If(IsTopLevel(item), 6, ImageWidth + 8)
-            Dim index As Integer = mIndex(item)
+            Dim index As Integer = Indice(item)
             If ImageList IsNot Nothing AndAlso index >= 0 AndAlso index < ImageList.Images.Count Then
                 Dim img As Image = ImageList.Images(index)
                 g.DrawImage(img, r.Left + 4, r.Top + (r.Height - img.Height) \ 2, img.Width, img.Height)

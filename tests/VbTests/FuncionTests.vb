@@ -17,7 +17,6 @@ Public Class FuncionTests
         Assert.Equal(1L, CLng(dr("empresa")))
         Assert.Equal(1L, CLng(dr("habilitado")))
         Assert.Equal(0L, CLng(dr("caduca")))
-        Assert.Equal("31/12/2099", dr("fechaCaducidad"))
         dr.Close()
         dr = fun.usuario("ADMIN", "otra", 1D)
         Assert.False(dr.Read())

@@ -18,17 +18,14 @@ Public Class InicioSistemaTests
 
         Dim config As String = Path.Combine(carpeta, "RedConfig.xml")
         Dim original As String = File.ReadAllText(config)
-        Dim anterior As String = Environment.CurrentDirectory
         For Each f As String In {"PruebaRed.rar", "PruebaRed.exe", "leeme.txt", "arrancado.txt"}
             File.Delete(Path.Combine(carpeta, f))
         Next
         Try
             File.WriteAllText(config, original.Replace("value=""Seguridad""", "value=""PruebaRed""").Replace("/var/tmp/OndaNetRed/", red))
-            Environment.CurrentDirectory = carpeta
-            Dim hilo As New Thread(Sub() Application.Run(New InicioSistema.ActualizaRed()))
-            hilo.SetApartmentState(ApartmentState.STA)
-            hilo.Start()
-            Assert.True(hilo.Join(60000), "ActualizaRed no terminó")
+            ' The program itself, in a process of its own: Mono's X11 driver keeps one UI thread.
+            Dim programa As Process = Process.Start(New ProcessStartInfo("mono", "InicioSistema.exe") With {.WorkingDirectory = carpeta, .UseShellExecute = False})
+            Assert.True(programa.WaitForExit(60000), "ActualizaRed no terminó")
             Dim arrancado As String = Path.Combine(carpeta, "arrancado.txt")
             Dim limite As Date = Now.AddSeconds(10)
             While Not File.Exists(arrancado) AndAlso Now < limite
@@ -38,7 +35,6 @@ Public Class InicioSistemaTests
             Assert.Equal("nuevo", File.ReadAllText(Path.Combine(carpeta, "leeme.txt")))
             Assert.True(File.Exists(arrancado), "no se arrancó PruebaRed.exe")
         Finally
-            Environment.CurrentDirectory = anterior
             File.WriteAllText(config, original)
             For Each f As String In {"PruebaRed.rar", "PruebaRed.exe", "leeme.txt", "arrancado.txt"}
                 File.Delete(Path.Combine(carpeta, f))

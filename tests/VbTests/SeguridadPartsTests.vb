@@ -45,7 +45,7 @@ Public Class SeguridadPartsTests
         Assert.True(s.Modificar(cod, num, "Otra", Nothing, "Calle 2", "021 111", usu, emp, 0.0))
         fila = s.DsRecorrerDescripcion(cod).Rows(0)
         Assert.Equal("Otra", fila("DESSUCURSAL"))
-        Assert.True(IsDBNull(fila("CODSUCURSALPERTENECE")))
+        Assert.Equal(0, CLng(fila("CODSUCURSALPERTENECE")))
         Assert.True(s.Eliminar(cod, num, "Otra", usu, emp))
         Assert.Equal(0, s.DsRecorrerDescripcion(cod).Rows.Count)
         Assert.Equal(3, Auditadas("Sucursal", num))

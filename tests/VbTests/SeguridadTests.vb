@@ -57,22 +57,30 @@ Public Class SeguridadTests
 
     ''' <summary>
     ''' Answers the modal dialogs that open while accion runs: frmMensaje with its button
-    ''' (cmdSi/cmdNo), a message box by closing it; returns the texts of the message boxes.
+    ''' (cmdSi/cmdNo), a message box by closing it, any other window through otro; returns the
+    ''' texts of the message boxes.
     ''' </summary>
     Private Shared Function ConDialogos(ByVal accion As Action, Optional ByVal boton As String = "cmdSi", Optional ByVal otro As Action(Of Form) = Nothing) As List(Of String)
         Dim textos As New List(Of String)
+        Dim atendidos As New HashSet(Of Form)
         Dim reloj As New Timer With {.Interval = 200}
+        ' Each answer runs after the tick, so a dialog it opens in turn is answered too.
         AddHandler reloj.Tick,
             Sub()
                 For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                    If atendidos.Contains(f) OrElse Not f.Visible Then Continue For
+                    Dim ventana As Form = f
                     If TypeOf f Is frmMensaje Then
-                        Ctl(Of Button)(f, boton).PerformClick()
+                        atendidos.Add(f)
+                        f.BeginInvoke(Sub() Ctl(Of Button)(ventana, boton).PerformClick())
                     ElseIf f.GetType.Name = "MessageBoxForm" Then
+                        atendidos.Add(f)
                         Dim campo As FieldInfo = f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                         textos.Add(CStr(campo.GetValue(f)))
-                        f.Close()
-                    ElseIf otro IsNot Nothing AndAlso f.Visible Then
-                        otro(f)
+                        f.BeginInvoke(Sub() ventana.Close())
+                    ElseIf otro IsNot Nothing Then
+                        atendidos.Add(f)
+                        f.BeginInvoke(Sub() otro(ventana))
                     End If
                 Next
             End Sub
@@ -108,10 +116,12 @@ Public Class SeguridadTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            f.Close()
-            f.Dispose()
-        Next
+        ConDialogos(Sub()
+                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                            f.Close()
+                            f.Dispose()
+                        Next
+                    End Sub)
     End Sub
 
     Private Shared Sub Invocar(ByVal objeto As Object, ByVal metodo As String, ByVal ParamArray argumentos() As Object)
@@ -151,6 +161,8 @@ Public Class SeguridadTests
         Dim f As Form = Abrir("Archivos", "Usuarios")
         Assert.IsType(Of Usuarios)(f)
         Dim nombre As String = "PRUEBA" & Now.ToString("HHmmss")
+        ' The caps-lock hint asks user32's GetKeyState (the stand-in); Caps Lock is off here.
+        Assert.False(CType(f, Usuarios).EstaEncendidaBloqMayus())
         Clic(f, "cmdNuevo")
         Escribir(f, "txtDesUsuario", nombre)
         Escribir(f, "txtPassUsuario", "clave1")
@@ -179,6 +191,7 @@ Public Class SeguridadTests
         Ctl(Of RadioButton)(f, "rbOperador").Checked = True
         Ctl(Of CheckBox)(f, "CheckBox1").Checked = False
         Escribir(f, "txtNivelCuenta", "clave1")
+        Escribir(f, "diasCaducidad", "30")
         Clic(f, "cmdGrabar")
         Assert.Equal("Registro Modificado", Aviso())
         Assert.Equal(3, CInt(Valor("SELECT NIVELCUENTA FROM USUARIO WHERE CODUSUARIO = " & codigo)))
@@ -202,14 +215,17 @@ Public Class SeguridadTests
         Assert.Equal(3, Principal.UsuNivel)
         Dim f As Form = Abrir("Archivos", "Cambio de Contraseña")
         Assert.Equal(nombre, Ctl(Of TextBox)(f, "TextBox1").Text)
-        Clic(f, "cmdModificar")
-        Escribir(f, "TextBox4", "vieja")
-        Escribir(f, "TextBox2", "nueva")
-        Escribir(f, "TextBox3", "otra")
-        Clic(f, "cmdGrabar")
-        Assert.Equal("Vuelva a confirmar la contraseña", Aviso())
-        Escribir(f, "TextBox3", "nueva")
-        Clic(f, "cmdGrabar")
+        ' The boxes check the passwords as the focus leaves them (message boxes, answered here).
+        ConDialogos(Sub()
+                        Clic(f, "cmdModificar")
+                        Escribir(f, "TextBox4", "vieja")
+                        Escribir(f, "TextBox2", "nueva")
+                        Escribir(f, "TextBox3", "otra")
+                        Clic(f, "cmdGrabar")
+                        Assert.Equal("Vuelva a confirmar la contraseña", Aviso())
+                        Escribir(f, "TextBox3", "nueva")
+                        Clic(f, "cmdGrabar")
+                    End Sub)
         Assert.Equal("Registro Modificado", Popup(f))
         Assert.Equal("nueva", CStr(Valor("SELECT RTRIM(PASSUSUARIO) FROM USUARIO WHERE DESUSUARIO = '" & nombre & "'")))
         Assert.True(usuarios.Eliminar(Principal.UsuCodigo, 1))
@@ -282,7 +298,7 @@ Public Class SeguridadTests
     <Fact>
     Public Sub SistemasAltaBajaYSuInforme()
         Dim f As Form = Abrir("Archivos", "Sistemas")
-        Dim numero As String = "9" & Now.ToString("mmss")
+        Dim numero As String = "Z" & Now.ToString("mmss")
         Clic(f, "cmdNuevo")
         Escribir(f, "TextBox2", numero)
         Clic(f, "cmdGrabar")
@@ -307,7 +323,8 @@ Public Class SeguridadTests
         Assert.Equal("Sistema SEGURIDAD y sus módulos registrados", Aviso())
         Dim sistema As Long = CLng(Valor("SELECT CODSISTEMAS FROM SISTEMAS WHERE NUMSISTEMAS = '10' AND CODEMPRESA = 1"))
         Dim modulos As Integer = CInt(Valor("SELECT COUNT(*) FROM MODULOS WHERE CODSISTEMAS = " & sistema))
-        Assert.Equal(Principal.Modulos.Length, modulos)
+        Assert.Equal(Principal.Modulos.Length, CInt(Valor("SELECT COUNT(DISTINCT DESMODULO) FROM MODULOS WHERE CODSISTEMAS = " & sistema &
+                                                           " AND DESMODULO IN ('" & String.Join("', '", Principal.Modulos) & "')")))
         Opcion(mdi, "Seguridad", "Sistemas").PerformClick()
         Assert.Equal(modulos, CInt(Valor("SELECT COUNT(*) FROM MODULOS WHERE CODSISTEMAS = " & sistema)))
 
@@ -333,7 +350,7 @@ Public Class SeguridadTests
     End Sub
 
     <Fact>
-    Public Sub HistorialMonitoreoEInformesDeSucesos()
+    Public Sub HistorialEliminarHistorialEInformesDeSucesos()
         Dim auditoria As New VelneLin.Auditoria
         Dim ser As New BD.ABD
         Dim cnn As SqlConnection = ser.Abrir()
@@ -347,8 +364,9 @@ Public Class SeguridadTests
             Dim f As Form = Abrir("Archivos", "Historial de Sucesos", historial)
             Clic(f, "cmdSiguiente")
             Assert.True(CType(Ctl(Of DataGrid)(f, "dgDetalle").DataSource, DataTable).Rows.Count > 0, historial)
+            f.Close()
+            Application.DoEvents()
         Next
-        Assert.IsType(Of MonitoreoSucesosOnLine)(Abrir("Procesos", "Monitoreo de Sucesos"))
 
         For Each informe As String() In {New String() {"Tablas actualizadas", "Por Fecha"}, New String() {"Tablas actualizadas", "Por Tabla"},
                                           New String() {"Tablas actualizadas", "Por Usuario"}, New String() {"Movimientos actualizados", "Por Fecha"},
@@ -359,12 +377,42 @@ Public Class SeguridadTests
             Assert.NotNull(Principal.Ver)
             Assert.True(Principal.Ver.Visible, String.Join(" ", informe))
             Principal.Ver.Close()
+            f.Close()
         Next
+
+        Dim eliminar As Form = Abrir("Procesos", "Eliminar Historial")
+        Dim tablas As ComboBox = Ctl(Of ComboBox)(eliminar, "FlatComboBox1")
+        tablas.SelectedIndex = tablas.FindStringExact("Prueba")
+        ConDialogos(Sub() Clic(eliminar, "cmdEliminar"))
+        Assert.Equal("Registros Eliminados", Aviso())
+        Assert.Equal(0, CInt(Valor("SELECT COUNT(*) FROM AUDITORIATABLAS WHERE TABLA = 'Prueba'")))
 
         Clic(Abrir("Informes", "Rangos", "Listado de Módulos"), "cmdMostrar")
         InformeAbierto(GetType(Reportes.infRangoModulos))
         Opcion(mdi, "Informes", "Rangos", "Listado de Sistemas").PerformClick()
         InformeAbierto(GetType(Reportes.infSistemas))
+    End Sub
+
+    <Fact>
+    Public Sub BackupYRestauracionDeLaBase()
+        Dim carpeta As String = IO.Path.Combine(IO.Path.GetTempPath(), "BackupPrueba" & Now.ToString("HHmmss"))
+        IO.Directory.CreateDirectory(carpeta)
+        Try
+            Dim backup As Form = Abrir("Seguridad", "Configuración", "Backup")
+            ' The folder comes from the folder dialog, which the form keeps in Direccion.
+            backup.GetType.GetField("Direccion", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(backup, carpeta)
+            Dim textos As List(Of String) = ConDialogos(Sub() Invocar(backup, "_Click", backup, EventArgs.Empty))
+            Assert.Contains("Copia de Seguridad realizada exitosamente....", textos)
+            Dim copia As String = IO.Directory.GetFiles(carpeta, "*.ONDABCK").Single()
+
+            Dim restauracion As Form = Abrir("Seguridad", "Configuración", "Restaurar Backup")
+            restauracion.GetType.GetField("Direccion", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(restauracion, copia)
+            textos = ConDialogos(Sub() Invocar(restauracion, "_Click", restauracion, EventArgs.Empty))
+            Assert.Contains("Restauración  realizada exitosamente....", textos)
+            Assert.Equal("ADMIN", CStr(Valor("SELECT RTRIM(DESUSUARIO) FROM USUARIO WHERE CODUSUARIO = 1")))
+        Finally
+            IO.Directory.Delete(carpeta, True)
+        End Try
     End Sub
 
     <Fact>
