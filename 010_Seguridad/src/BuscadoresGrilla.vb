@@ -49,7 +49,7 @@ Public Class BuscadoresGrilla
         Dim sql As String
         Dim condicion As String = sentencia_where
         If condicion.Trim = "" Then condicion = "CODEMPRESA = "
-        If condicion.TrimEnd.EndsWith("=") Then condicion = condicion & Principal.EmpCodigo
+        If condicion.TrimEnd.EndsWith("=") Then condicion = condicion & "@CODEMPRESA"
 
         sql = "SELECT " & Principal.CodigoBus & " AS CODIGO, " & Principal.NumCodigoBus & " AS NUMERO, " &
               Principal.DescripcionBus & " AS DESCRIPCION"
@@ -69,6 +69,7 @@ Public Class BuscadoresGrilla
             cmd.Connection = sqlc
             cmd.CommandText = sql
             cmd.Parameters.AddWithValue("@BUSCAR", "%" & txtBuscar.Text.Trim & "%")
+            cmd.Parameters.AddWithValue("@CODEMPRESA", Principal.EmpCodigo)
             Dim da As New SqlDataAdapter(cmd)
             da.Fill(dtBusqueda)
         Catch ex As Exception

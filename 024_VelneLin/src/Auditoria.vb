@@ -448,17 +448,22 @@ Public Class Auditoria
             " CASE WHEN  MG.ANULAR = 0 THEN 'No' ELSE 'Si' END AS ANULAR, " &
             " M.DESMODULO AS DESMODULO " &
             " FROM MODULOS M, MODULOGRUPO MG " &
-            " WHERE M.CODSISTEMAS =        " & CodSistema & " " &
-            " AND  MG.CODMODULO = M.CODMODULO AND  MG.CODIGO_GRUPO =   " & CodGrupo & " AND  MG.CODEMPRESA =   " & codEmpresa & " " &
+            " WHERE M.CODSISTEMAS = @CODSISTEMA " &
+            " AND  MG.CODMODULO = M.CODMODULO AND  MG.CODIGO_GRUPO = @CODGRUPO AND  MG.CODEMPRESA = @CODEMPRESA " &
             " ORDER BY DESMODULO "
 
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql
+            cmd.Parameters.Clear()
+            cmd.Parameters.AddWithValue("@CODSISTEMA", CodSistema)
+            cmd.Parameters.AddWithValue("@CODGRUPO", CodGrupo)
+            cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
             da = New SqlDataAdapter(cmd)
             da.Fill(dtModuloUsuario)
         Catch ex As Exception
         Finally
+            cmd.Parameters.Clear()
             ser.Cerrar(sqlc)
         End Try
         Return dtModuloUsuario

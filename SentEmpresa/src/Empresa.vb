@@ -56,22 +56,23 @@ Public Class Empresa
                               ByVal telefono As String, ByVal codUsuario As Long, ByVal codEmpresa As Long) As Boolean
         Return Grabar("ModificarEmpresa",
             "UPDATE EMPRESA SET NOMFANTASIA = @NOMFANTASIA, RUCCONTRIBUYENTE = @RUC, DIRECCION = @DIRECCION, TELEFONO = @TELEFONO " &
-            "WHERE CODEMPRESA = " & codigo,
+            "WHERE CODEMPRESA = @CODIGO",
             CStr(codigo), nomFantasia, 0, 1, 0, codUsuario, codEmpresa,
-            "@NOMFANTASIA", nomFantasia, "@RUC", ruc, "@DIRECCION", direccion, "@TELEFONO", telefono)
+            "@NOMFANTASIA", nomFantasia, "@RUC", ruc, "@DIRECCION", direccion, "@TELEFONO", telefono, "@CODIGO", codigo)
     End Function
 
     Public Function Eliminar(ByVal codigo As Long, ByVal nomFantasia As String, ByVal codUsuario As Long, ByVal codEmpresa As Long) As Boolean
-        Return Grabar("EliminarEmpresa", "DELETE FROM EMPRESA WHERE CODEMPRESA = " & codigo,
-                      CStr(codigo), nomFantasia, 0, 0, 1, codUsuario, codEmpresa)
+        Return Grabar("EliminarEmpresa", "DELETE FROM EMPRESA WHERE CODEMPRESA = @CODIGO",
+                      CStr(codigo), nomFantasia, 0, 0, 1, codUsuario, codEmpresa, "@CODIGO", codigo)
     End Function
 
     ''' <summary>Llena y devuelve siempre la misma tabla; vacía si la consulta falla.</summary>
-    Private Function Llenar(ByVal tabla As DataTable, ByVal sql As String) As DataTable
+    Private Function Llenar(ByVal tabla As DataTable, ByVal sql As String, Optional ByVal codigo As Object = Nothing) As DataTable
         tabla.Rows.Clear()
         ser.Abrir(sqlc)
         Try
             Dim da As New SqlDataAdapter(sql, sqlc)
+            If codigo IsNot Nothing Then da.SelectCommand.Parameters.AddWithValue("@CODIGO", codigo)
             da.Fill(tabla)
         Catch ex As Exception
         Finally
@@ -87,6 +88,6 @@ Public Class Empresa
 
     Public Function DsRecorrerDescripcion(ByVal codigo As Long) As DataTable
         Return Llenar(dtDescripcion, "SELECT CODEMPRESA, RTRIM(NOMFANTASIA) AS NOMFANTASIA, RTRIM(RUCCONTRIBUYENTE) AS RUCCONTRIBUYENTE, " &
-            "RTRIM(DIRECCION) AS DIRECCION, RTRIM(TELEFONO) AS TELEFONO FROM EMPRESA WHERE CODEMPRESA = " & codigo)
+            "RTRIM(DIRECCION) AS DIRECCION, RTRIM(TELEFONO) AS TELEFONO FROM EMPRESA WHERE CODEMPRESA = @CODIGO", codigo)
     End Function
 End Class

@@ -53,10 +53,10 @@ Public Class Sucursal
         Return Grabar("InsertarSucursal",
             "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSUCURSAL), 0) + 1 FROM SUCURSAL) " &
             "INSERT INTO SUCURSAL(CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODZONA, DIRECCION, TELEFONO, CODSUCURSALPERTENECE, CODUSUARIO, CODEMPRESA, FECGRA) " &
-            "VALUES(@CODIGO, @NUMSUCURSAL, @DESSUCURSAL, @CODZONA, @DIRECCION, @TELEFONO, @PERTENECE, " & codUsuario & ", " & codEmpresa & ", GETDATE())",
+            "VALUES(@CODIGO, @NUMSUCURSAL, @DESSUCURSAL, @CODZONA, @DIRECCION, @TELEFONO, @PERTENECE, @CODUSUARIO, @CODEMPRESA, GETDATE())",
             numSucursal, desSucursal, 1, 0, 0, codUsuario, codEmpresa,
             "@NUMSUCURSAL", numSucursal, "@DESSUCURSAL", desSucursal, "@CODZONA", Nulo(codZona), "@DIRECCION", direccion,
-            "@TELEFONO", telefono, "@PERTENECE", Nulo(codSucursal))
+            "@TELEFONO", telefono, "@PERTENECE", Nulo(codSucursal), "@CODUSUARIO", codUsuario, "@CODEMPRESA", codEmpresa)
     End Function
 
     Public Function Modificar(ByVal codSucursal As Long, ByVal numSucursal As String, ByVal desSucursal As String, ByVal codZona As Object,
@@ -64,25 +64,27 @@ Public Class Sucursal
                               ByVal codSucursalOrigen As Object) As Boolean
         Return Grabar("ModificarSucursal",
             "UPDATE SUCURSAL SET NUMSUCURSAL = @NUMSUCURSAL, DESSUCURSAL = @DESSUCURSAL, CODZONA = @CODZONA, DIRECCION = @DIRECCION, " &
-            "TELEFONO = @TELEFONO, CODSUCURSALPERTENECE = @PERTENECE, CODUSUARIO = " & codUsuario & ", FECGRA = GETDATE() " &
-            "WHERE CODSUCURSAL = " & codSucursal & " AND CODEMPRESA = " & codEmpresa,
+            "TELEFONO = @TELEFONO, CODSUCURSALPERTENECE = @PERTENECE, CODUSUARIO = @CODUSUARIO, FECGRA = GETDATE() " &
+            "WHERE CODSUCURSAL = @CODSUCURSAL AND CODEMPRESA = @CODEMPRESA",
             numSucursal, desSucursal, 0, 1, 0, codUsuario, codEmpresa,
             "@NUMSUCURSAL", numSucursal, "@DESSUCURSAL", desSucursal, "@CODZONA", Nulo(codZona), "@DIRECCION", direccion,
-            "@TELEFONO", telefono, "@PERTENECE", Nulo(codSucursalOrigen))
+            "@TELEFONO", telefono, "@PERTENECE", Nulo(codSucursalOrigen), "@CODUSUARIO", codUsuario,
+            "@CODSUCURSAL", codSucursal, "@CODEMPRESA", codEmpresa)
     End Function
 
     Public Function Eliminar(ByVal codSucursal As Long, ByVal numSucursal As String, ByVal desSucursal As String,
                              ByVal codUsuario As Long, ByVal codEmpresa As Long) As Boolean
-        Return Grabar("EliminarSucursal", "DELETE FROM SUCURSAL WHERE CODSUCURSAL = " & codSucursal & " AND CODEMPRESA = " & codEmpresa,
-                      numSucursal, desSucursal, 0, 0, 1, codUsuario, codEmpresa)
+        Return Grabar("EliminarSucursal", "DELETE FROM SUCURSAL WHERE CODSUCURSAL = @CODSUCURSAL AND CODEMPRESA = @CODEMPRESA",
+                      numSucursal, desSucursal, 0, 0, 1, codUsuario, codEmpresa, "@CODSUCURSAL", codSucursal, "@CODEMPRESA", codEmpresa)
     End Function
 
     ''' <summary>Llena y devuelve siempre la misma tabla; vacía si la consulta falla.</summary>
-    Private Function Llenar(ByVal tabla As DataTable, ByVal sql As String) As DataTable
+    Private Function Llenar(ByVal tabla As DataTable, ByVal sql As String, ByVal nombre As String, ByVal valor As Object) As DataTable
         tabla.Rows.Clear()
         ser.Abrir(sqlc)
         Try
             Dim da As New SqlDataAdapter(sql, sqlc)
+            da.SelectCommand.Parameters.AddWithValue(nombre, valor)
             da.Fill(tabla)
         Catch ex As Exception
         Finally
@@ -93,7 +95,7 @@ Public Class Sucursal
 
     ''' <summary>Los CODSUCURSAL de la empresa, en orden.</summary>
     Public Function DsRecorrerCodigo(ByVal codEmpresa As Long) As DataTable
-        Return Llenar(dtCodigo, "SELECT CODSUCURSAL FROM SUCURSAL WHERE CODEMPRESA = " & codEmpresa & " ORDER BY CODSUCURSAL")
+        Return Llenar(dtCodigo, "SELECT CODSUCURSAL FROM SUCURSAL WHERE CODEMPRESA = @CODEMPRESA ORDER BY CODSUCURSAL", "@CODEMPRESA", codEmpresa)
     End Function
 
     ''' <summary>Una sucursal, con número y nombre de la sucursal a la que pertenece.</summary>
@@ -101,11 +103,11 @@ Public Class Sucursal
         Return Llenar(dtDescripcion, "SELECT RTRIM(S.NUMSUCURSAL) AS NUMSUCURSAL, RTRIM(S.DESSUCURSAL) AS DESSUCURSAL, " &
             "RTRIM(S.DIRECCION) AS DIRECCION, RTRIM(S.TELEFONO) AS TELEFONO, ISNULL(S.CODZONA, 0) AS CODZONA, ISNULL(S.CODSUCURSALPERTENECE, 0) AS CODSUCURSALPERTENECE, " &
             "RTRIM(P.NUMSUCURSAL) AS NUMSUCURSALPERTENECE, RTRIM(P.DESSUCURSAL) AS DESSUCURSALPERTENECE " &
-            "FROM SUCURSAL S LEFT OUTER JOIN SUCURSAL P ON S.CODSUCURSALPERTENECE = P.CODSUCURSAL WHERE S.CODSUCURSAL = " & codigo)
+            "FROM SUCURSAL S LEFT OUTER JOIN SUCURSAL P ON S.CODSUCURSALPERTENECE = P.CODSUCURSAL WHERE S.CODSUCURSAL = @CODSUCURSAL", "@CODSUCURSAL", codigo)
     End Function
 
     ''' <summary>Las zonas de la empresa como CODIGO y DESCRIPCION, por nombre.</summary>
     Public Function Zona(ByVal codEmpresa As Long) As DataTable
-        Return Llenar(dtZona, "SELECT CODZONA AS CODIGO, RTRIM(DESZONA) AS DESCRIPCION FROM ZONA WHERE CODEMPRESA = " & codEmpresa & " ORDER BY DESZONA")
+        Return Llenar(dtZona, "SELECT CODZONA AS CODIGO, RTRIM(DESZONA) AS DESCRIPCION FROM ZONA WHERE CODEMPRESA = @CODEMPRESA ORDER BY DESZONA", "@CODEMPRESA", codEmpresa)
     End Function
 End Class

@@ -17,10 +17,13 @@ Public Class sentCircuito
         ser.Abrir(sqlc)
         myTrans = sqlc.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarCircuito")
         cmd = New SqlCommand("INSERT INTO CIRCUITO(CODCIRCUITO, DESCIRCUITO, ESTADO, CODUSUARIO, CODEMPRESA, FECGRA) " &
-                             "VALUES(" & codigo & ", @DESCIRCUITO, @ESTADO, " & codUsuario & ", " & codEmpresa & ", GETDATE())", sqlc, myTrans)
+                             "VALUES(@CODCIRCUITO, @DESCIRCUITO, @ESTADO, @CODUSUARIO, @CODEMPRESA, GETDATE())", sqlc, myTrans)
         Try
+            cmd.Parameters.AddWithValue("@CODCIRCUITO", codigo)
             cmd.Parameters.AddWithValue("@DESCIRCUITO", If(descripcion, ""))
             cmd.Parameters.AddWithValue("@ESTADO", If(estado, DBNull.Value))
+            cmd.Parameters.AddWithValue("@CODUSUARIO", codUsuario)
+            cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
             cmd.ExecuteNonQuery()
             cmd.Parameters.Clear()
             auditoria.InsertarTabla("Circuito", CStr(codigo), descripcion, 1, 0, 0, codUsuario, codEmpresa, cmd)
