@@ -27,7 +27,7 @@ Public Class MonitoreoSucesosOnLine
     End Sub
     Private Sub Limpiar()
         dtDetalle.Rows.Clear()
-        dgDetalle.DataSource = Nothing
+        dgDetalle.DataSource = dtDetalle
         dgDetalle.TableStyles.Clear()
     End Sub
 

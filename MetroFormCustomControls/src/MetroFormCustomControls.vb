@@ -39,4 +39,11 @@ Public Class CustomButton
         End If
         MyBase.OnMouseLeave(e)
     End Sub
+
+    ' Mono's Button leaves out a line of text taller than the room inside its borders (Acceso's
+    ' 24-pixel buttons with a substituted font); the text is drawn over the whole button.
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        MyBase.OnPaint(e)
+        TextRenderer.DrawText(e.Graphics, Text, Font, ClientRectangle, ForeColor, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+    End Sub
 End Class

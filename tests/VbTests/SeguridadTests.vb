@@ -394,6 +394,28 @@ Public Class SeguridadTests
     End Sub
 
     <Fact>
+    Public Sub MonitoreoDeSucesosMuestraLosDeHoyYSeActualiza()
+        Dim f As Form = Abrir("Procesos", "Monitoreo de Sucesos")
+        Dim grilla As DataGrid = Ctl(Of DataGrid)(f, "dgDetalle")
+        Dim ser As New BD.ABD
+        Dim cnn As SqlConnection = ser.Abrir()
+        Dim auditoria As New VelneLin.Auditoria
+        auditoria.InsertarTabla("Monitoreo", "1", "SUCESO DE PRUEBA", 1, 0, 0, 1, 1, New SqlCommand("", cnn))
+        ser.Cerrar(cnn)
+        ' The Timer reloads every second; the new event becomes the grid's current row.
+        Dim hasta As Date = Now.AddSeconds(5)
+        Dim tabla As DataTable = Nothing
+        Do
+            Application.DoEvents()
+            tabla = TryCast(grilla.DataSource, DataTable)
+        Loop Until (tabla IsNot Nothing AndAlso tabla.Select("MOVIMIENTO = 'Monitoreo'").Length > 0) OrElse Now > hasta
+        Valor("DELETE FROM AUDITORIATABLAS WHERE TABLA = 'Monitoreo'")
+        Assert.Equal("Registro creado", CStr(tabla.Select("MOVIMIENTO = 'Monitoreo'")(0)("ABM")))
+        Assert.Equal(tabla.Rows.Count - 1, grilla.CurrentCell.RowNumber)
+        f.Close()
+    End Sub
+
+    <Fact>
     Public Sub BackupYRestauracionDeLaBase()
         Dim carpeta As String = IO.Path.Combine(IO.Path.GetTempPath(), "BackupPrueba" & Now.ToString("HHmmss"))
         IO.Directory.CreateDirectory(carpeta)
