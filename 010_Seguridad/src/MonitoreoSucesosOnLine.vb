@@ -83,7 +83,7 @@ Public Class MonitoreoSucesosOnLine
                     dgDetalle.CurrentCell = celdaX
                 Else
                     dgDetalle.TableStyles.Clear()
-                    dgDetalle.DataSource = Nothing
+                    dgDetalle.DataSource = dtDetalle
                 End If
             Else
                 Dim intUlt As Integer = intCantidadAnterior - 1
