@@ -172,7 +172,7 @@ WHERE S.CODSUCURSAL = " & suc
 PrecioUnitario - porcentajeDescuento As PRECIOSANYCER, total As TOTALNETO, 
 PrecioUnitario - PorcentajeDescuento AS PRECIONETO, ImporteDescItems * Cantidad AS TOTALDESCUENTO, 
 TasaImpuesto AS IVA, porcentajedescuento AS PORCENDESCUENTO, Codigo AS CODIGOBARRA, 
-Descripcion AS DESPRODUCTO, 
+Descripcion AS DESPRODUCTO, liquidacionIva AS TOTALIVA, 
 (SELECT MAX(NUMMEDIDA) FROM UNIDADMEDIDA U WHERE U.CODUNIDADMEDIDADE = unidadMedida) AS NUMMEDIDA 
 FROM [dbo].[V_FACTURA_DETALLE] WHERE CODVENTA = " & codventa & " 
 ORDER BY lineanumero "

@@ -197,7 +197,7 @@ Public Class Usuarios
         ' The role defaults to Operador on a cleared form.
         rbOperador.Checked = True
         chbAccTotSuc.Checked = False
-        PassCaducidad.Checked = False
+        ContraseñaCaducidad.Checked = False
         CheckBox1.Checked = False
         Fecha1.Text = ""
     End Sub

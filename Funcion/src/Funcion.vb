@@ -240,16 +240,16 @@ Public Class Funcion
 #Region "Acceso"
 
     ''' <summary>
-    ''' Fila del usuario en la empresa (con su contraseña), abierta hasta que se cierre el lector.
+    ''' Fila del usuario en la empresa por su nombre (con su contraseña, que compara el llamador),
+    ''' abierta hasta que se cierre el lector.
     ''' </summary>
     Public Function usuario(ByVal desUsuario As String, ByVal password As String, ByVal codEmpresa As Object) As SqlDataReader
         Dim cnn As SqlConnection = ser.Abrir()
         Dim comando As New SqlCommand("SELECT CODUSUARIO AS codigo, RTRIM(DESUSUARIO) AS usuario, RTRIM(PASSUSUARIO) AS password, " &
             "NIVELCUENTA AS nivel, CODEMPRESA AS empresa, ISNULL(CADUCA, 0) AS caduca, ISNULL(HABILITADO, 0) AS habilitado, " &
             "ISNULL(CONVERT(VARCHAR(10), FECHACADUCIDAD, 103), '') AS fechaCaducidad " &
-            "FROM USUARIO WHERE DESUSUARIO = @USUARIO AND PASSUSUARIO = @PASSWORD AND CODEMPRESA = @CODEMPRESA", cnn)
+            "FROM USUARIO WHERE DESUSUARIO = @USUARIO AND CODEMPRESA = @CODEMPRESA", cnn)
         comando.Parameters.AddWithValue("@USUARIO", If(desUsuario, ""))
-        comando.Parameters.AddWithValue("@PASSWORD", If(password, ""))
         comando.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
         Try
             Return comando.ExecuteReader(CommandBehavior.CloseConnection)

@@ -10,7 +10,7 @@ Public Class sentCircuito
 
     ''' <summary>
     ''' Graba el circuito con la clave que da el llamador, en una transacción con su fila de
-    ''' auditoría; False ante cualquier error (clave repetida incluida).
+    ''' auditoría; False ante cualquier error. CIRCUITO no tiene clave: el llamador da Maximo + 1.
     ''' </summary>
     Public Function Insertar(ByVal codigo As Long, ByVal descripcion As String, ByVal estado As Object,
                              ByVal codUsuario As Long, ByVal codEmpresa As Long) As Boolean

@@ -197,6 +197,13 @@ Public Class SeguridadTests
         Assert.Equal(3, CInt(Valor("SELECT NIVELCUENTA FROM USUARIO WHERE CODUSUARIO = " & codigo)))
         Assert.Equal(0, CInt(Valor("SELECT HABILITADO FROM USUARIO WHERE CODUSUARIO = " & codigo)))
         Assert.Equal(1, CInt(Valor("SELECT CODSUCURSALPERTENECE FROM USUARIO WHERE CODUSUARIO = " & codigo)))
+        ' Nuevo starts the next user without the expiry of the one on screen.
+        Assert.True(Ctl(Of CheckBox)(f, "ContraseñaCaducidad").Checked)
+        Clic(f, "cmdNuevo")
+        Assert.False(Ctl(Of CheckBox)(f, "ContraseñaCaducidad").Checked)
+        Clic(f, "cmdCancelar")
+        Clic(f, "cmdUltimo")
+        Assert.Equal(nombre, Ctl(Of TextBox)(f, "txtDesUsuario").Text)
 
         Clic(f, "cmdReporte")
         InformeAbierto(GetType(Reportes.infUsuario))
@@ -216,9 +223,13 @@ Public Class SeguridadTests
         Dim f As Form = Abrir("Archivos", "Cambio de Contraseña")
         Assert.Equal(nombre, Ctl(Of TextBox)(f, "TextBox1").Text)
         ' The boxes check the passwords as the focus leaves them (message boxes, answered here).
+        ' A wrong current password gets only the form's own message.
+        Escribir(f, "TextBox4", "otra")
+        Assert.Equal({"Verifique su clave, vuelva a intentarlo"}, ConDialogos(Sub() Invocar(f, "TextBox4_Validated", f, EventArgs.Empty)))
         ConDialogos(Sub()
                         Clic(f, "cmdModificar")
                         Escribir(f, "TextBox4", "vieja")
+                        Invocar(f, "TextBox4_Validated", f, EventArgs.Empty)
                         Escribir(f, "TextBox2", "nueva")
                         Escribir(f, "TextBox3", "otra")
                         Clic(f, "cmdGrabar")
