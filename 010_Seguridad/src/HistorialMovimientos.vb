@@ -208,6 +208,9 @@ Public Class HistorialMovimientos
             MsgBox(ex.ToString)
         Finally
             MakeStyleDetalle()
+            ' VelneLin refills the same table on each call; the grid lets go of it so that binding
+            ' it again shows the new rows (Mono's grid misses the first refill).
+            dgDetalle.DataSource = Nothing
             If Not dtDetalle.Rows.Count = 0 Then
                 dgDetalle.DataSource = dtDetalle
                 dgDetalle.CurrentCell = New DataGridCell(dtDetalle.Rows.Count - 1, 0)

@@ -278,6 +278,9 @@ Public Class HistorialTablas
             ' This runs whether or not the query threw, so the grid is always left either styled
             ' with data or empty.
             MakeStyleDetalle()
+            ' VelneLin refills the same table on each call; the grid lets go of it so that binding
+            ' it again shows the new rows (Mono's grid misses the first refill).
+            dgDetalle.DataSource = Nothing
             If Not dtDetalle.Rows.Count = 0 Then
                 dgDetalle.DataSource = dtDetalle
                 Dim pos As Integer = dtDetalle.Rows.Count - 1

@@ -40,6 +40,9 @@ Public Class MDISeguridad
 
         formulario.MdiParent = Me
         formulario.Icon = Me.Icon
+        ' Mono scales a form to its font as it loads; one already maximized would have its
+        ' laid-out controls scaled past the window's edge.
+        If formulario.WindowState = FormWindowState.Maximized Then formulario.AutoScale = False
         formulario.Show()
 
         Me.Refresh()

@@ -71,7 +71,7 @@ Public Class MonitoreoSucesosOnLine
             MsgBox(ex.ToString)
         Finally
             ' The grid is rebound only when the row count differs from the previous tick. An equal
-            ' count leaves the binding as it is and just reselects the last row.
+            ' count leaves the binding as it is and just reselects the last row, when there is one.
             If dtDetalle.Rows.Count <> intCantidadAnterior Then
                 If dtDetalle.Rows.Count <> 0 Then
                     MakeStyleDetalle()
@@ -85,7 +85,7 @@ Public Class MonitoreoSucesosOnLine
                     dgDetalle.TableStyles.Clear()
                     dgDetalle.DataSource = dtDetalle
                 End If
-            Else
+            ElseIf intCantidadAnterior > 0 Then
                 Dim intUlt As Integer = intCantidadAnterior - 1
                 Dim celdaX As New DataGridCell(intUlt, 0)
                 dgDetalle.CurrentCell = celdaX

@@ -64,12 +64,12 @@ Partial Class frmMensaje
         Me.AcceptButton = Me.cmdSi
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.CancelButton = Me.cmdNo
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.ClientSize = New System.Drawing.Size(360, 108)
         Me.ControlBox = False
         Me.Controls.Add(Me.cmdNo)
         Me.Controls.Add(Me.cmdSi)
         Me.Controls.Add(Me.lblMensaje)
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.Name = "frmMensaje"
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen

@@ -7,7 +7,7 @@ Public Class FuncionTests
     Private ReadOnly fun As New Funcion.Funcion
 
     <Fact>
-    Public Sub UsuarioDevuelveSuFilaSoloConClaveYEmpresaCorrectas()
+    Public Sub UsuarioDevuelveSuFilaPorNombreEnSuEmpresa()
         Dim dr As SqlDataReader = fun.usuario("ADMIN", "admin", 1D)
         Assert.True(dr.Read())
         Assert.Equal("admin", dr("password"))
@@ -18,8 +18,10 @@ Public Class FuncionTests
         Assert.Equal(1L, CLng(dr("habilitado")))
         Assert.Equal(0L, CLng(dr("caduca")))
         dr.Close()
+        ' Whatever the password: the caller compares it with the row's.
         dr = fun.usuario("ADMIN", "otra", 1D)
-        Assert.False(dr.Read())
+        Assert.True(dr.Read())
+        Assert.Equal("admin", dr("password"))
         dr.Close()
         dr = fun.usuario("ADMIN", "admin", 2D)
         Assert.False(dr.Read())

@@ -374,7 +374,7 @@ Public Class SeguridadTests
         For Each historial As String In {"Tablas", "Movimientos"}
             Dim f As Form = Abrir("Archivos", "Historial de Sucesos", historial)
             Clic(f, "cmdSiguiente")
-            Assert.True(CType(Ctl(Of DataGrid)(f, "dgDetalle").DataSource, DataTable).Rows.Count > 0, historial)
+            Assert.True(Ctl(Of DataGrid)(f, "dgDetalle").VisibleRowCount > 0, historial)
             f.Close()
             Application.DoEvents()
         Next
@@ -406,8 +406,16 @@ Public Class SeguridadTests
 
     <Fact>
     Public Sub MonitoreoDeSucesosMuestraLosDeHoyYSeActualiza()
+        ' A day with no events yet: the window keeps polling on the empty grid.
+        Valor("DELETE FROM AUDITORIATABLAS WHERE FECHA >= CAST(GETDATE() AS DATE) DELETE FROM AUDITORIAMOVIMIENTOS WHERE FECHA >= CAST(GETDATE() AS DATE)")
         Dim f As Form = Abrir("Procesos", "Monitoreo de Sucesos")
         Dim grilla As DataGrid = Ctl(Of DataGrid)(f, "dgDetalle")
+        Dim espera As Date = Now.AddSeconds(2.5)
+        Do
+            Application.DoEvents()
+        Loop Until Now > espera
+        Assert.False(f.IsDisposed)
+        Assert.Equal(0, CType(grilla.DataSource, DataTable).Rows.Count)
         Dim ser As New BD.ABD
         Dim cnn As SqlConnection = ser.Abrir()
         Dim auditoria As New VelneLin.Auditoria
@@ -424,6 +432,31 @@ Public Class SeguridadTests
         Assert.Equal("Registro creado", CStr(tabla.Select("MOVIMIENTO = 'Monitoreo'")(0)("ABM")))
         Assert.Equal(tabla.Rows.Count - 1, grilla.CurrentCell.RowNumber)
         f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub LasVentanasMaximizadasMuestranSusBotonesYGrillaDentro()
+        For Each ruta As String() In {New String() {"Procesos", "Asignar Permisos"}, New String() {"Archivos", "Historial de Sucesos", "Tablas"},
+                                       New String() {"Archivos", "Historial de Sucesos", "Movimientos"}, New String() {"Procesos", "Monitoreo de Sucesos"}}
+            Dim f As Form = Abrir(ruta)
+            Assert.Equal(FormWindowState.Maximized, f.WindowState)
+            For Each c As Control In f.Controls
+                If TypeOf c Is Button OrElse TypeOf c Is DataGrid Then Assert.True(f.ClientRectangle.Contains(c.Bounds), ruta.Last() & " " & c.Name)
+            Next
+            f.Close()
+            Application.DoEvents()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub LaPreguntaSiNoMuestraSusDosBotones()
+        Dim pregunta As New frmMensaje
+        Ctl(Of Label)(pregunta, "lblMensaje").Text = "¿Está seguro de eliminar los registros?"
+        pregunta.Show()
+        Application.DoEvents()
+        Assert.True(pregunta.ClientRectangle.Contains(Ctl(Of Button)(pregunta, "cmdSi").Bounds))
+        Assert.True(pregunta.ClientRectangle.Contains(Ctl(Of Button)(pregunta, "cmdNo").Bounds))
+        pregunta.Close()
     End Sub
 
     <Fact>
