@@ -49,7 +49,7 @@ namespace SentCategoria
                 // category gets 1, after keys 1..7 the next gets 8. Both values are stored
                 // upper-cased.
                 sql = "DECLARE @CODIGO AS NUMERIC(18) " +
-                      "SET @CODIGO = (SELECT ISNULL(MAX(CODCATEGORIA), 0) + 1 FROM CATEGORIAPRODUCTO) " +
+                      "SET @CODIGO = (SELECT ISNULL(MAX(CODCATEGORIA), 0) + 1 FROM CATEGORIAPRODUCTO WITH (UPDLOCK, HOLDLOCK)) " +
                       "INSERT INTO CATEGORIAPRODUCTO(CODCATEGORIA, NUMCATEGORIA, DESCATEGORIA, CODUSUARIO, CODEMPRESA, FECGRA) " +
                       "VALUES(@CODIGO, UPPER(@NUMCATEGORIA), UPPER(@DESCATEGORIA), " + codUsuario + ", " + codEmpresa + ", GETDATE())";
                 cmd.CommandText = sql;
