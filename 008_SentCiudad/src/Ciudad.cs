@@ -66,12 +66,13 @@ public class Ciudad
             // receives the same value as CODCIUDAD.
             sql = "DECLARE @CODIGO AS NUMERIC(18) "
                 + "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD) "
-                + "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @CODIGO, UPPER(@DESCRIPCION), NULL " + ", NULL" + ", " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE() )";
+                + "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @CODIGO, UPPER(@DESCRIPCION), @CODDEPARTAMENTO " + ", NULL" + ", " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE() )";
             cmd.CommandText = sql;
             cmd.Parameters.Clear();
             // A null description is sent as an empty string. Upper-casing is done by the server
             // through UPPER, not in C#.
             cmd.Parameters.AddWithValue("@DESCRIPCION", (object)descripcion ?? "");
+            cmd.Parameters.AddWithValue("@CODDEPARTAMENTO", codDepartamento == "NULL" ? DBNull.Value : (object)codDepartamento);
             cmd.ExecuteNonQuery();
             // The parameters are cleared because the same command object goes to the audit call
             // next. That lets the audit write run on this connection and inside this transaction.
@@ -113,12 +114,13 @@ public class Ciudad
         {
             sql = "";
             sql = "UPDATE CIUDAD SET "
-                + "DESCIUDAD = UPPER(@DESCRIPCION), CODZONA = NULL"
+                + "DESCIUDAD = UPPER(@DESCRIPCION), CODDEPARTAMENTO = @CODDEPARTAMENTO, CODZONA = NULL"
                 + ", CODUSUARIO = " + codUsuario + ", FECGRA = GETDATE() "
                 + "WHERE CODCIUDAD = " + codigo;
             cmd.CommandText = sql;
             cmd.Parameters.Clear();
             cmd.Parameters.AddWithValue("@DESCRIPCION", (object)descripcion ?? "");
+            cmd.Parameters.AddWithValue("@CODDEPARTAMENTO", codDepartamento == "NULL" ? DBNull.Value : (object)codDepartamento);
             cmd.ExecuteNonQuery();
             cmd.Parameters.Clear();
 
@@ -255,6 +257,7 @@ public class Ciudad
             da.Fill(dtDepartamento);
         }
         catch (Exception ex) { }
+        finally { ser.Cerrar(ref sqlc); }
 
         return dtDepartamento;
     }

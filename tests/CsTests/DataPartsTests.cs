@@ -205,13 +205,15 @@ namespace CsTests
         {
             var p = new SentCiudad.Ciudad();
             string num = "C" + DatosPartes.Unico();
-            Assert.True(p.Insertar(num, "villa " + num, "0", Usu, Emp));
+            Assert.True(p.Insertar(num, "villa " + num, "4", Usu, Emp));
             long codigo = DatosPartes.Codigo("SELECT CODCIUDAD FROM CIUDAD WHERE DESCIUDAD = @p0", "VILLA " + num);
             Assert.Contains(p.DsRecorrerCodigo(Emp).Rows.Cast<DataRow>(), r => Convert.ToInt64(r[0]) == codigo);
             Assert.Equal(codigo.ToString(), p.DsRecorrerDescripcion(codigo).Rows[0]["NUMCIUDAD"]);
+            Assert.Equal(4L, Convert.ToInt64(p.DsRecorrerDescripcion(codigo).Rows[0]["DEPARTAMENTO"]));
 
             Assert.True(p.Modificar(codigo, num, "villa rica " + num, "0", Usu, Emp));
             Assert.Equal("VILLA RICA " + num, p.DsRecorrerDescripcion(codigo).Rows[0]["DESCIUDAD"]);
+            Assert.IsType<DBNull>(p.DsRecorrerDescripcion(codigo).Rows[0]["DEPARTAMENTO"]);
 
             Assert.True(p.Eliminar(codigo, num, "VILLA RICA " + num, Usu, Emp));
             Assert.Equal(0, p.DsRecorrerDescripcion(codigo).Rows.Count);
