@@ -69,7 +69,7 @@ namespace SentContactoC
 			long num = checked(sentFuncion.Maximo("CODNOMBRECONTACTO2", "NOMBRECONTACTO2") + 1);
 			// The current time is turned into text and parsed back with the es-PY culture, so the
 			// value sent in FECGRA follows that culture's date format.
-			b = DateTime.Parse(Conversions.ToString(DateAndTime.Now), formato);
+			b = DateTime.Parse(DateAndTime.Now.ToString(formato), formato);
 			strFecha = Conversions.ToString(b);
 			myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "ContactoClienteInsertar");
 			sqlCommand.Connection = cnn;
@@ -159,7 +159,7 @@ namespace SentContactoC
 		{
 			cnn = new SqlConnection();
 			cnn = ser.Abrir();
-			b = DateTime.Parse(Conversions.ToString(DateAndTime.Now), formato);
+			b = DateTime.Parse(DateAndTime.Now.ToString(formato), formato);
 			strFecha = Conversions.ToString(b);
 			try
 			{
