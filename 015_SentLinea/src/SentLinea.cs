@@ -44,7 +44,7 @@ namespace SentLinea {
 			try {
 				sql = "";
 				sql = "DECLARE @CODIGO AS NUMERIC(18) " +
-					"SET @CODIGO = (SELECT ISNULL(MAX(CODLINEA), 0) + 1 FROM LINEA) " +
+					"SET @CODIGO = (SELECT ISNULL(MAX(CODLINEA), 0) + 1 FROM LINEA WITH (UPDLOCK, HOLDLOCK)) " +
 					"INSERT INTO LINEA(CODLINEA, NUMLINEA, DESLINEA, CODUSUARIO, CODEMPRESA, FECGRA) " +
 					"VALUES(@CODIGO, UPPER(@NUMLINEA), UPPER(@DESLINEA), " + Convert.ToString(codUsuario) + ", " +
 					Convert.ToString(codEmpresa) + ", GETDATE())";
