@@ -269,9 +269,9 @@ namespace SentClientesCtaBancaria
             withBlock.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            // Inner joins mean an account row whose bank or CUENTABANCARIA entry is missing is
-            // left out of the result, even though the ISNULL defaults are in the select list.
-            sql = " SELECT CC.CODCLIENTE, RTRIM(CL.APELLIDO) + ' ' + RTRIM(CL.NOMBRE) AS CLIENTE, " + " ISNULL(CC.NUMCUENTA,'') AS NUMCUENTA, " + " ISNULL(CB.DESCRIPCION,'') AS DESCRIPCION, " + " ISNULL(CC.CODBANCO,0) AS CODBANCO, " + " ISNULL(RTRIM(B.NUMBANCO),'') AS NUMBANCO, ISNULL(RTRIM(B.DESBANCO),'') AS DESBANCO, ISNULL(RTRIM(CC.TITULAR),'') AS TITULAR " + " FROM CLIENTESCTABANCARIA CC " + " INNER JOIN CLIENTES CL ON CC.CODCLIENTE = CL.CODCLIENTE " + " INNER JOIN BANCO B ON CC.CODBANCO = B.CODBANCO" + "  INNER JOIN CUENTABANCARIA CB ON CC.NUMCUENTA = CB.NUMCUENTA AND CC.CODBANCO = CB.CODBANCO  " + " WHERE CC.CODEMPRESA = " + Conversions.ToString(codempresa) + " AND CC.CODCLIENTE = " + Conversions.ToString(codigo) + " ";
+            // The inner join to BANCO means an account row whose bank is missing is left out of
+            // the result; a missing CUENTABANCARIA entry only leaves DESCRIPCION empty.
+            sql = " SELECT CC.CODCLIENTE, RTRIM(CL.APELLIDO) + ' ' + RTRIM(CL.NOMBRE) AS CLIENTE, " + " ISNULL(CC.NUMCUENTA,'') AS NUMCUENTA, " + " ISNULL(CB.DESCRIPCION,'') AS DESCRIPCION, " + " ISNULL(CC.CODBANCO,0) AS CODBANCO, " + " ISNULL(RTRIM(B.NUMBANCO),'') AS NUMBANCO, ISNULL(RTRIM(B.DESBANCO),'') AS DESBANCO, ISNULL(RTRIM(CC.TITULAR),'') AS TITULAR " + " FROM CLIENTESCTABANCARIA CC " + " INNER JOIN CLIENTES CL ON CC.CODCLIENTE = CL.CODCLIENTE " + " INNER JOIN BANCO B ON CC.CODBANCO = B.CODBANCO" + "  LEFT JOIN CUENTABANCARIA CB ON CC.NUMCUENTA = CB.NUMCUENTA AND CC.CODBANCO = CB.CODBANCO  " + " WHERE CC.CODEMPRESA = " + Conversions.ToString(codempresa) + " AND CC.CODCLIENTE = " + Conversions.ToString(codigo) + " ";
             try
             {
                 cmd.Connection = sqlc;

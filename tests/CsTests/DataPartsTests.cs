@@ -290,6 +290,9 @@ namespace CsTests
             DataRow fila = p.DsRecorrerDescripcion(Emp, cliente).Select("NUMCUENTA = '" + cuenta + "'").Single();
             Assert.Equal("juan perez", fila["TITULAR"]);
             Assert.Equal("CAJA DE AHORRO", fila["DESCRIPCION"]);
+            // Una cuenta que no está entre las cuentas bancarias de la empresa también se lista.
+            Assert.True(p.Insertar(cliente, "PEREZ JUAN", banco, "BANCO NACIONAL", cuenta + "B", "juan perez", Usu, Emp));
+            Assert.Equal("", p.DsRecorrerDescripcion(Emp, cliente).Select("NUMCUENTA = '" + cuenta + "B'").Single()["DESCRIPCION"]);
 
             Assert.True(p.Modificar(cliente, "PEREZ JUAN", banco.ToString(), "BANCO NACIONAL", cuenta, "juan y ana perez", Usu, Emp));
             Assert.Equal("juan y ana perez", p.DsRecorrerDescripcion(Emp, cliente).Select("NUMCUENTA = '" + cuenta + "'").Single()["TITULAR"]);
