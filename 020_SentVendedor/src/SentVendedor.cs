@@ -52,9 +52,10 @@ namespace SentVendedor
 
             // Commission text is normalised from "1.234,5" style to "1234.5": thousands dots are
             // dropped first, then the decimal comma becomes a dot. Swapping the two steps would
-            // delete the decimal point, and input already using a dot as the decimal separator
-            // loses it, so "12.5" becomes "125".
-            porcentaje = porcentaje.Replace(".", "");
+            // delete the decimal point. Text without a comma is taken as already using a dot as
+            // the decimal separator and is left as it is, so "12.5" stays "12.5".
+            if (porcentaje.Contains(","))
+                porcentaje = porcentaje.Replace(".", "");
             porcentaje = porcentaje.Replace(",", ".");
 
             // The command and transaction are instance fields shared by every method, so one
@@ -139,7 +140,8 @@ namespace SentVendedor
             if (Operators.CompareString(Usuario, "0", false) == 0)
                 Usuario = "NULL";
 
-            porcentaje = porcentaje.Replace(".", "");
+            if (porcentaje.Contains(","))
+                porcentaje = porcentaje.Replace(".", "");
             porcentaje = porcentaje.Replace(",", ".");
 
             myTrans = sqlc.BeginTransaction(System.Data.IsolationLevel.ReadCommitted, "ModificarVendedor");

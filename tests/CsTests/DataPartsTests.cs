@@ -309,8 +309,9 @@ namespace CsTests
         {
             var p = new SentVendedor.SentVendedor();
             string num = "V" + DatosPartes.Unico();
-            Assert.True(p.Insertar(num, "vendedor " + num, "mcal lopez 123", "021 123", "0981 123", "1234567", "1,5", "1", "0", "0", Usu, Emp));
+            Assert.True(p.Insertar(num, "vendedor " + num, "mcal lopez 123", "021 123", "0981 123", "1234567", "12.5", "1", "0", "0", Usu, Emp));
             long codigo = DatosPartes.Codigo("SELECT CODVENDEDOR FROM VENDEDOR WHERE NUMVENDEDOR = @p0", num);
+            Assert.Equal(12.5m, Convert.ToDecimal(DatosPartes.Valor("SELECT PORCENCOMI FROM VENDEDOR WHERE CODVENDEDOR = @p0", codigo)));
             Assert.Contains(p.DsRecorrerCodigo(Emp).Rows.Cast<DataRow>(), r => Convert.ToInt64(r[0]) == codigo);
             DataRow fila = p.DsRecorrerDescripcion(codigo).Rows[0];
             Assert.Equal("VENDEDOR " + num, fila["DESVENDEDOR"]);
