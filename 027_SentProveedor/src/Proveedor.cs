@@ -83,7 +83,7 @@ namespace SentProveedor
                 // The new key is MAX+1 computed inside the same statement, so an empty table
                 // starts at 1. Under ReadCommitted two concurrent inserts can compute the same key
                 // and one of them fails.
-                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODPROVEEDOR), 0) + 1 FROM PROVEEDOR) INSERT INTO PROVEEDOR(CODPROVEEDOR, NUMPROVEEDOR, NOMBRE, APELLIDO, NUMCEDULA, RUC, DIRECCION, CODZONA, CODCIUDAD, TELEFONO, CELULAR, FAX, EMAIL, WEB, CODPLANCUENTA, OBSERVACION, CODPLANCUENTACHEQUE, CODCOMPROBANTE, PLAZOENTREGA, CANTIDADDIAS, CODCONDICION, BENEFICIARIO, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMPROVEEDOR), UPPER(@NOMBRE), UPPER(@APELLIDO), UPPER(@NUMCEDULA), UPPER(@RUC), UPPER(@DIRECCION), @CODZONA, @CODCIUDAD,  UPPER(@TELEFONO), UPPER(@CELULAR), UPPER(@FAX), UPPER(@EMAIL), UPPER(@WEB), @CODPLANCUENTA, UPPER(@OBSERVACION), NULL, @CODCOMPROBANTE, @PLAZOENTREGA, @CANTIDADDIAS, @CODCONDICION,  @BENEFICIARIO, " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE()) ";
+                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODPROVEEDOR), 0) + 1 FROM PROVEEDOR) INSERT INTO PROVEEDOR(CODPROVEEDOR, NUMPROVEEDOR, NOMBRE, APELLIDO, NUMCEDULA, RUC, DIRECCION, CODZONA, CODCIUDAD, TELEFONO, CELULAR, FAX, EMAIL, WEB, CODPLANCUENTA, OBSERVACION, CODPLANCUENTACHEQUE, CODCOMPROBANTE, PLAZOENTREGA, CANTIDADDIAS, CODCONDICION, BENEFICIARIO, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMPROVEEDOR), UPPER(@NOMBRE), UPPER(@APELLIDO), UPPER(@NUMCEDULA), UPPER(@RUC), UPPER(@DIRECCION), @CODZONA, @CODCIUDAD,  UPPER(@TELEFONO), UPPER(@CELULAR), UPPER(@FAX), UPPER(@EMAIL), UPPER(@WEB), @CODPLANCUENTA, UPPER(@OBSERVACION), @CODPLANCUENTACHEQUE, @CODCOMPROBANTE, @PLAZOENTREGA, @CANTIDADDIAS, @CODCONDICION,  @BENEFICIARIO, " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE()) ";
                 cmd.CommandText = sql;
                 cmd.Parameters.AddWithValue("@NUMPROVEEDOR", numproveedor.TrimEnd());
                 // Quotes in names and address are replaced with spaces even though the values are
@@ -103,6 +103,7 @@ namespace SentProveedor
                 cmd.Parameters.AddWithValue("@WEB", web.TrimEnd());
                 cmd.Parameters.AddWithValue("@CODPLANCUENTA", ValorSql(codcuenta));
                 cmd.Parameters.AddWithValue("@OBSERVACION", obs.TrimEnd());
+                cmd.Parameters.AddWithValue("@CODPLANCUENTACHEQUE", ValorSql(ctacheque));
                 cmd.Parameters.AddWithValue("@CODCOMPROBANTE", ValorSql(comprobante));
                 cmd.Parameters.AddWithValue("@PLAZOENTREGA", ValorSql(plazoentrega));
                 cmd.Parameters.AddWithValue("@CANTIDADDIAS", ValorSql(plazopago));
@@ -366,9 +367,12 @@ namespace SentProveedor
             {
                 ProjectData.SetProjectError(ex);
                 Exception exception = ex;
-                // Errors are swallowed and yield an empty table. There is no finally here, so this
-                // method leaves the connection open.
+                // Errors are swallowed and yield an empty table.
                 ProjectData.ClearProjectError();
+            }
+            finally
+            {
+                ser.Cerrar(ref sqlc);
             }
             return dtZona;
         }
@@ -402,7 +406,8 @@ namespace SentProveedor
             {
                 // If ExecuteReader threw, dr is still null on a first call or an old closed reader
                 // on later calls.
-                dr.Close();
+                if (dr is object)
+                    dr.Close();
                 ser.Cerrar(ref sqlc);
             }
             // Returns the highest number, not the next one; a failed query returns "0".
