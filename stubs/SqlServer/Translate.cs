@@ -51,7 +51,7 @@ sealed class Sql
         public override void Visit(UpdateSpecification n) => s.Add(n);
         public override void Visit(IIfCall n) => s.Add(n);
         public override void Visit(ParameterlessCall n) => s.Add(n);
-        public override void Visit(TableHint n) => s.Add(n);
+        public override void Visit(NamedTableReference n) { if (n.TableHints.Count > 0) s.Add(n); }
         public override void Visit(ExpressionWithSortOrder n) => s.Add(n);
     }
 
@@ -196,7 +196,8 @@ sealed class Sql
             case IIfCall c: return $"(CASE WHEN {R(c.Predicate)} THEN {R(c.ThenExpression)} ELSE {R(c.ElseExpression)} END)";
             case ParameterlessCall p:
                 return p.ParameterlessCallType == ParameterlessCallType.CurrentTimestamp ? "tsql.getdate()" : "'dbo'";
-            case TableHint: return " ";
+            case NamedTableReference t: // locking hints have no PostgreSQL form: the table and its alias stay
+                return R(t.FirstTokenIndex, Math.Max(t.SchemaObject.LastTokenIndex, t.Alias?.LastTokenIndex ?? 0), t);
             case ExpressionWithSortOrder o: // SQL Server sorts NULL first
                 return R(o.Expression) + (o.SortOrder == SortOrder.Descending ? " DESC NULLS LAST" : " ASC NULLS FIRST");
         }
