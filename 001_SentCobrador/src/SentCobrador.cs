@@ -64,7 +64,7 @@ namespace SentCobrador {
                 // The new CODCOBRADOR is MAX+1 over the whole table, or 1 when the table is empty.
                 // It is computed in the same statement as the INSERT, inside the transaction.
                 sql = "DECLARE @CODIGO AS NUMERIC(18) " +
-                    "SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRADOR), 0) + 1 FROM COBRADOR) " +
+                    "SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRADOR), 0) + 1 FROM COBRADOR WITH (UPDLOCK, HOLDLOCK)) " +
                     "INSERT INTO COBRADOR(CODCOBRADOR, NUMCOBRADOR, DESCOBRADOR, USUARIO, CODUSUARIO, CODEMPRESA, FECGRA, PORCENCOMI, NROPLANILLA, NROCUENTA, ESTADOCOBRADOR) " +
                     "VALUES(@CODIGO, UPPER(@NUMCOBRADOR), UPPER(@DESCOBRADOR), @USUARIO, " + codUsuario + ", " + codEmpresa + ", GETDATE(), @PORCENCOMI, @NROPLANILLA, @NROCUENTA, @ESTADOCOBRADOR)"; 
                 cmd.CommandText = sql;
@@ -297,7 +297,7 @@ namespace SentCobrador {
                 // Drivers get their own sequence: MAX(CODCHOFER)+1, or 1 for an empty table. Only
                 // the code, the description, the user and the company are stored.
                 sql = "DECLARE @CODIGO AS NUMERIC(18) " +
-                    "SET @CODIGO = (SELECT ISNULL(MAX(CODCHOFER), 0) + 1 FROM CHOFERES) " +
+                    "SET @CODIGO = (SELECT ISNULL(MAX(CODCHOFER), 0) + 1 FROM CHOFERES WITH (UPDLOCK, HOLDLOCK)) " +
                     "INSERT INTO CHOFERES(CODCHOFER, NUMCHOFER, DESCHOFER, CODUSUARIO, CODEMPRESA, FECGRA) " +
                     "VALUES(@CODIGO, UPPER(@NUMCHOFER), UPPER(@DESCHOFER), " + codUsuario + ", " + codEmpresa + ", GETDATE())";
                 cmd.CommandText = sql;

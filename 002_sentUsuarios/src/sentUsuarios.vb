@@ -32,7 +32,7 @@ Public Class sentUsuarios
         cmd.Parameters.Clear()
         Try
             sql = ""
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODUSUARIO), 0) + 1 FROM USUARIO) " &
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODUSUARIO), 0) + 1 FROM USUARIO WITH (UPDLOCK, HOLDLOCK)) " &
                 "INSERT INTO USUARIO(CODUSUARIO, DESUSUARIO, PASSUSUARIO, NIVELCUENTA, USUGRA, " &
                 " CODEMPRESA, FECGRA, CODSUCURSALPERTENECE, CADUCA, HABILITADO) " &
                 " VALUES (@CODIGO, " & "@DESUSUARIO, " & "@PASSUSUARIO, " & Nivel & ", " &
@@ -186,7 +186,7 @@ Public Class sentUsuarios
         cmd.Parameters.Clear()
         Try
             sql = ""
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODMODULO), 0) + 1 FROM MODULOS) " &
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODMODULO), 0) + 1 FROM MODULOS WITH (UPDLOCK, HOLDLOCK)) " &
                   "IF NOT EXISTS(SELECT DESMODULO FROM MODULOS WHERE CODSISTEMAS = " & sistema & " AND DESMODULO = " & "@DESMODULO" & " AND CODEMPRESA = " & codEmpresa & ") " & vbCrLf &
                     "BEGIN " & vbCrLf &
                     "   INSERT INTO MODULOS(CODMODULO, CODSISTEMAS, CODEMPRESA, DESMODULO, USUARIO, FECGRA) " &
@@ -219,7 +219,7 @@ Public Class sentUsuarios
         cmd.Parameters.Clear()
         Try
             sql = ""
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSISTEMAS), 0) + 1 FROM SISTEMAS) " &
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSISTEMAS), 0) + 1 FROM SISTEMAS WITH (UPDLOCK, HOLDLOCK)) " &
                   "IF NOT EXISTS(SELECT DESSISTEMAS FROM SISTEMAS WHERE NUMSISTEMAS = " & "@NUMSISTEMAS" & " AND CODEMPRESA = " & codEmpresa & ") " & vbCrLf &
                   "BEGIN " & vbCrLf &
                   "   INSERT INTO SISTEMAS(CODSISTEMAS, NUMSISTEMAS, CODEMPRESA, DESSISTEMAS, CODUSUARIO, FECGRA) " &

@@ -53,7 +53,7 @@ namespace SentCondicionCompra
                 sql = "";
                 // The new CODCONDICION is the table-wide maximum plus one, not per company. An
                 // empty table yields 1.
-                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODCONDICION), 0) + 1 FROM CONDICIONPAGO) INSERT INTO CONDICIONPAGO (CODCONDICION,NUMCONDICION,DESCONDICION, TIPOCONDICION, CODUSUARIO, CODEMPRESA, FECGRA)  VALUES (@CODIGO, @NUMCONDICION, @DESCONDICION, @TIPOCONDICION, " + codusuario + "," + codempresa + ", GETDATE())";
+                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODCONDICION), 0) + 1 FROM CONDICIONPAGO WITH (UPDLOCK, HOLDLOCK)) INSERT INTO CONDICIONPAGO (CODCONDICION,NUMCONDICION,DESCONDICION, TIPOCONDICION, CODUSUARIO, CODEMPRESA, FECGRA)  VALUES (@CODIGO, @NUMCONDICION, @DESCONDICION, @TIPOCONDICION, " + codusuario + "," + codempresa + ", GETDATE())";
                 cmd = new SqlCommand(sql, cnn);
                 cmd.Parameters.AddWithValue("@NUMCONDICION", numcondicion.ToUpper());
                 cmd.Parameters.AddWithValue("@DESCONDICION", descripcion.ToUpper());

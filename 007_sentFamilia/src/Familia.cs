@@ -62,7 +62,7 @@ namespace sentFamilia
 				sql = "";
 				// The new CODFAMILIA is MAX+1 over the whole table, not per company; an empty
 				// table yields 1, and a table whose top code is 41 yields 42.
-				sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFAMILIA), 0) + 1 FROM FAMILIA) INSERT INTO FAMILIA(CODFAMILIA, NUMFAMILIA, DESFAMILIA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMFAMILIA), UPPER(@DESFAMILIA), " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE())";
+				sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFAMILIA), 0) + 1 FROM FAMILIA WITH (UPDLOCK, HOLDLOCK)) INSERT INTO FAMILIA(CODFAMILIA, NUMFAMILIA, DESFAMILIA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMFAMILIA), UPPER(@DESFAMILIA), " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE())";
 				cmd.CommandText = sql;
 				// Parameters are cleared before and after each use because cmd is a shared field
 				// reused by every method, including the audit call.

@@ -65,7 +65,7 @@ public class Ciudad
             // example, a highest code of 41 gives 42, and an empty table gives 1. NUMCIUDAD
             // receives the same value as CODCIUDAD.
             sql = "DECLARE @CODIGO AS NUMERIC(18) "
-                + "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD) "
+                + "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD WITH (UPDLOCK, HOLDLOCK)) "
                 + "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @CODIGO, UPPER(@DESCRIPCION), @CODDEPARTAMENTO " + ", NULL" + ", " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE() )";
             cmd.CommandText = sql;
             cmd.Parameters.Clear();
@@ -284,7 +284,7 @@ public class Ciudad
         {
             sql = "";
             sql = "DECLARE @CODIGO AS NUMERIC(18) "
-                + "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD) "
+                + "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD WITH (UPDLOCK, HOLDLOCK)) "
                 + "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @CODIGO, UPPER(@DESCRIPCION), NULL " + ", @CODZONA" + ", " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE() )";
             cmd.CommandText = sql;
             cmd.Parameters.Clear();

@@ -62,9 +62,9 @@ namespace SenSubCategoria
             {
                 sql = "";
                 // The new key is MAX(CODSUBCATEGORIA) + 1 over the whole table, not per company,
-                // and 1 when the table is empty; two concurrent inserts under ReadCommitted can
-                // compute the same key.
-                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSUBCATEGORIA), 0) + 1 FROM SUBCATEGORIAPRODUCTO) INSERT INTO SUBCATEGORIAPRODUCTO(CODSUBCATEGORIA, NUMSUBCATEGORIA, DESSUBCATEGORIA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMSUBCATEGORIA), UPPER(@DESSUBCATEGORIA), " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE())";
+                // and 1 when the table is empty; the locked read makes a concurrent insert wait
+                // for this one.
+                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSUBCATEGORIA), 0) + 1 FROM SUBCATEGORIAPRODUCTO WITH (UPDLOCK, HOLDLOCK)) INSERT INTO SUBCATEGORIAPRODUCTO(CODSUBCATEGORIA, NUMSUBCATEGORIA, DESSUBCATEGORIA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMSUBCATEGORIA), UPPER(@DESSUBCATEGORIA), " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE())";
                 cmd.CommandText = sql;
                 cmd.Parameters.Clear();
                 cmd.Parameters.AddWithValue("@NUMSUBCATEGORIA", codigo ?? "");

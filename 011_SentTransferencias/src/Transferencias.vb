@@ -48,7 +48,7 @@ Public Class Transferencias
             cmd.Parameters.AddWithValue("@pCODTICKETBAL", If(CodTicketBal, ""))
             sql = ""
             sql = "DECLARE @EXISTE INTEGER, @CONDICION INTEGER, @NUMEROCOMPROBANTE INTEGER, @NUMORDEN INTEGER, " & _
-                "@CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODTRANSFERENCIA), 0) + 1 FROM TRANFERENCIA) " & _
+                "@CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODTRANSFERENCIA), 0) + 1 FROM TRANFERENCIA WITH (UPDLOCK, HOLDLOCK)) " & _
                 "SET @CONDICION = 10 SET @NUMORDEN = @pNUMCOMPROBANTE" & _
                 " /*(SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & CodEmpresa & _
                 " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @pIP AND D.CODCOMPROBANTE = " & TipoComprobante & ")*/ " & _
@@ -915,7 +915,7 @@ Public Class Transferencias
                 " AND NUMBASCULA =  @pNUMBASCULA), 0)  " & _
                 " IF  @CODTICKETBAL = 0 " & _
                 "	BEGIN " & _
-                " SET @CODTICKETBAL = (SELECT ISNULL(MAX(CODTICKETBAL), 0) + 1 FROM TRANSFERENCIABALANCEADO) " & _
+                " SET @CODTICKETBAL = (SELECT ISNULL(MAX(CODTICKETBAL), 0) + 1 FROM TRANSFERENCIABALANCEADO WITH (UPDLOCK, HOLDLOCK)) " & _
                 "	END " & _
                 " INSERT INTO TRANSFERENCIABALANCEADO (CODTICKETBAL, NUMBASCULA, NUMTICKETBAL, EMPRESAORIGEN, " & _
                 "EMPRESADESTINO,   " & _

@@ -51,7 +51,7 @@ namespace sentTipoListaPrecio
                 sql = "";
                 // The next code is computed as MAX(CODLISTA)+1 inside the same statement, so an
                 // empty table yields 1; with existing codes 1..7 the new row gets 8.
-                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODLISTA), 0) + 1 FROM TIPOLISTA) INSERT INTO TIPOLISTA(CODLISTA, NUMLISTA, DESLISTA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @NUMLISTA, @DESLISTA, " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codUsuario) + ", " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codEmpresa) + ", GETDATE())";
+                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODLISTA), 0) + 1 FROM TIPOLISTA WITH (UPDLOCK, HOLDLOCK)) INSERT INTO TIPOLISTA(CODLISTA, NUMLISTA, DESLISTA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @NUMLISTA, @DESLISTA, " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codUsuario) + ", " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codEmpresa) + ", GETDATE())";
                 cmd.CommandText = sql;
                 // Parameters are cleared before and after the statement because one command object
                 // is shared by every method and by the audit call.

@@ -32,7 +32,7 @@ Public Class sentPrecioPrioridad
                 "WHERE ORDEN >= " & orden & " and ORDEN < " & ordenanterior & " "
             ' The new key is MAX+1 inside the same batch and transaction; an empty table yields 1.
             sql = sql & " DECLARE @CODIGO AS NUMERIC(18) " & _
-                "SET @CODIGO = (SELECT ISNULL(MAX(CODPRIORIDAD), 0) + 1 FROM PRECIOPRIORIDAD) " & _
+                "SET @CODIGO = (SELECT ISNULL(MAX(CODPRIORIDAD), 0) + 1 FROM PRECIOPRIORIDAD WITH (UPDLOCK, HOLDLOCK)) " & _
                 "INSERT INTO PRECIOPRIORIDAD(CODPRIORIDAD, NUMPRIORIDAD, DESPRIORIDAD, ORDEN, CODUSUARIO, " & _
                 "CODEMPRESA, FECGRA) " & _
                 "VALUES(@CODIGO, @NUMPRIORIDAD, @DESPRIORIDAD, " & orden & ", " & codUsuario & ", " & codEmpresa & ", GETDATE())"

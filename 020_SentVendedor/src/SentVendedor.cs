@@ -68,10 +68,10 @@ namespace SentVendedor
             {
                 sql = "";
                 // The new CODVENDEDOR is MAX + 1 computed inside the same statement, giving 1 on
-                // an empty table. Under ReadCommitted two concurrent inserts can read the same
-                // MAX, so uniqueness depends on constraints on the table.
+                // an empty table. The MAX is read under UPDLOCK, HOLDLOCK, so a concurrent insert
+                // waits for this transaction and reads the new MAX.
                 sql = "DECLARE @CODIGO AS NUMERIC(18) " +
-                    "SET @CODIGO = (SELECT ISNULL(MAX(CODVENDEDOR), 0) + 1 FROM VENDEDOR) " +
+                    "SET @CODIGO = (SELECT ISNULL(MAX(CODVENDEDOR), 0) + 1 FROM VENDEDOR WITH (UPDLOCK, HOLDLOCK)) " +
 
                 "INSERT INTO VENDEDOR" +
                 "(CODVENDEDOR, NUMVENDEDOR, DESVENDEDOR, DIRECCION, TELEFONO, CELULAR, USUARIO, CODUSUARIO, CODEMPRESA, FECGRA, " +

@@ -69,7 +69,7 @@ Public Class Ajustes
             ' and 16 already exist, 17 is stored and returned as NUMERO. DETPC.ULTIMO then takes
             ' the number actually used.
             sql = "DECLARE @EXISTE INTEGER, @CONDICION INTEGER, @NUMEROCOMPROBANTE INTEGER, @NUMORDEN INTEGER, " & _
-                  "@CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODAJUSTE), 0) + 1 FROM AJUSTE) " & _
+                  "@CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODAJUSTE), 0) + 1 FROM AJUSTE WITH (UPDLOCK, HOLDLOCK)) " & _
                   "SET @CONDICION = 10 " & _
                   "SET @NUMORDEN = @PNUMERO /* " & _
                   "(SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codigoEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @PIP AND D.CODCOMPROBANTE = " & codigoComprobante & ")*/ " & _

@@ -113,7 +113,7 @@ Public Class Cobranzas
 
                         sql = ""
                         sql = "DECLARE @CODIGO AS NUMERIC(18) " & vbCrLf &
-                              "SET @CODIGO = (SELECT ISNULL(MAX(CODVENTA), 0) + 1 FROM VENTAS) " & vbCrLf &
+                              "SET @CODIGO = (SELECT ISNULL(MAX(CODVENTA), 0) + 1 FROM VENTAS WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                               "INSERT INTO VENTAS(CODVENTA, CODMONEDA, CODUSUARIO, CODEMPRESA, CODSUCURSAL, " & vbCrLf &
                               "CODCLIENTE, CODCOMPROBANTE, NUMVENTA, NUMVENTATIMBRADO, FECHAVENTA, PORCENTAJEDESCUENTO, CODVENDEDOR, TIPOVENTA, " & vbCrLf &
                               "COTIZACION1, COTIZACION2, MODALIDADPAGO, " & vbCrLf &
@@ -250,7 +250,7 @@ Public Class Cobranzas
                 Nrocobro = cobro
                 sql = ""
                 sql = " DECLARE @CODIGO AS NUMERIC(18) " & vbCrLf &
-                      " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS) " & vbCrLf &
+                      " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                       " INSERT INTO COBRANZAS (CODCOBRANZA, CODUSUARIO, CODEMPRESA, CODSUCURSAL, CODMONEDA, MON_CODMONEDA, " &
                          " MONEDARECIBO, CODCOMPROBANTE, CODCOBRADOR, CODCLIENTE, CODFORCOBRO, NUMCOMPROBANTE, TIPCOBRO, IMPORTECOBRO, " &
                          " SALDOCOBRO, FECHACOBRO, TOTALDESCUENTO, COTIZACION1, COTIZACION2, COTIZACION1MR, COTIZACION2MR, " &
@@ -272,7 +272,7 @@ Public Class Cobranzas
                             importe = dtdetalle.Rows(i)("IMPORTE")
                             importe = importe.Replace(".", "")
                             importe = importe.Replace(",", ".")
-                            sql = sql & " SET @CODIGOAFECTADA = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA) " & vbCrLf &
+                            sql = sql & " SET @CODIGOAFECTADA = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                             " INSERT INTO FACTURAAFECTADA(CODAFECTADA, CODUSUARIO, CODEMPRESA, " & vbCrLf &
                             " CODCOBRANZA, CODMONEDA, CODFORCOBRO, CODNUMEROCUOTA, CODVENTA, IMPORTE, FECGRA) " & vbCrLf &
                             " VALUES(@CODIGOAFECTADA, " & codUsuario & ", " & codEmpresa & ", @CODIGO, " & vbCrLf &
@@ -290,7 +290,7 @@ Public Class Cobranzas
                 If Nrocobro = cobro Then
                     sql = ""
                     sql = " DECLARE @CODIGO AS NUMERIC(18) " & vbCrLf &
-                    " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS) " & vbCrLf &
+                    " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                     " INSERT INTO COBRANZAS (CODCOBRANZA, CODUSUARIO, CODEMPRESA, CODSUCURSAL, CODMONEDA, MON_CODMONEDA, " &
                       " MONEDARECIBO, CODCOMPROBANTE, CODCOBRADOR, CODCLIENTE, CODFORCOBRO, NUMCOMPROBANTE, TIPCOBRO, IMPORTECOBRO, " &
                       " SALDOCOBRO, FECHACOBRO, TOTALDESCUENTO, COTIZACION1, COTIZACION2, COTIZACION1MR, COTIZACION2MR, " &
@@ -312,7 +312,7 @@ Public Class Cobranzas
                                 importe = dtdetalle.Rows(i)("IMPORTE")
                                 importe = importe.Replace(".", "")
                                 importe = importe.Replace(",", ".")
-                                sql = sql & " SET @CODIGOAFECTADA = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA) " & vbCrLf &
+                                sql = sql & " SET @CODIGOAFECTADA = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                                 " INSERT INTO FACTURAAFECTADA(CODAFECTADA, CODUSUARIO, CODEMPRESA, " & vbCrLf &
                                 " CODCOBRANZA, CODMONEDA, CODFORCOBRO, CODNUMEROCUOTA, CODVENTA, IMPORTE, FECGRA) " & vbCrLf &
                                " VALUES(@CODIGOAFECTADA, " & codUsuario & ", " & codEmpresa & ", @CODIGO, " & vbCrLf &
@@ -329,7 +329,7 @@ Public Class Cobranzas
 
                     sql = ""
                     sql = " DECLARE @CODIGO AS NUMERIC(18) " & vbCrLf &
-                          " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS) " & vbCrLf &
+                          " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                           " INSERT INTO COBRANZAS (CODCOBRANZA, CODUSUARIO, CODEMPRESA, CODSUCURSAL, CODMONEDA, MON_CODMONEDA, " &
                           " MONEDARECIBO, CODCOMPROBANTE, CODCOBRADOR, CODCLIENTE, CODFORCOBRO, NUMCOMPROBANTE, TIPCOBRO, IMPORTECOBRO, " &
                           " SALDOCOBRO, FECHACOBRO, TOTALDESCUENTO, COTIZACION1, COTIZACION2, COTIZACION1MR, COTIZACION2MR, " &
@@ -351,7 +351,7 @@ Public Class Cobranzas
                                 importe = dtdetalle.Rows(i)("IMPORTE")
                                 importe = importe.Replace(".", "")
                                 importe = importe.Replace(",", ".")
-                                sql = sql & " SET @CODIGOAFECTADA = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA) " & vbCrLf &
+                                sql = sql & " SET @CODIGOAFECTADA = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                                 " INSERT INTO FACTURAAFECTADA(CODAFECTADA, CODUSUARIO, CODEMPRESA, " & vbCrLf &
                                 " CODCOBRANZA, CODMONEDA, CODFORCOBRO, CODNUMEROCUOTA, CODVENTA, IMPORTE, FECGRA) " & vbCrLf &
                                " VALUES(@CODIGOAFECTADA, " & codUsuario & ", " & codEmpresa & ", @CODIGO, " & vbCrLf &
@@ -535,7 +535,7 @@ Public Class Cobranzas
 
             sql = ""
             sql = " DECLARE @CODIGO AS NUMERIC(18) " & vbCrLf &
-                  " SET @CODIGO = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA) " & vbCrLf &
+                  " SET @CODIGO = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                   " INSERT INTO FACTURAAFECTADA(CODAFECTADA, CODUSUARIO, CODEMPRESA, " & vbCrLf &
                   " CODCOBRANZA, CODMONEDA, CODFORCOBRO, CODNUMEROCUOTA, CODVENTA, IMPORTE, FECGRA) " & vbCrLf &
                   " VALUES(@CODIGO, " & codUsuario & ", " & codEmpresa & ", " & codCobranza & ", " & vbCrLf &
@@ -642,7 +642,7 @@ Public Class Cobranzas
             importe = importe.Replace(",", ".")
 
             sql = " DECLARE @CODIGO AS NUMERIC(18) " & vbCrLf &
-                  " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS) " & vbCrLf &
+                  " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                   " INSERT INTO COBRANZAS (CODCOBRANZA, CODUSUARIO, CODEMPRESA, CODSUCURSAL, CODMONEDA, MON_CODMONEDA, " &
                      " MONEDARECIBO, CODCOMPROBANTE, CODCOBRADOR, CODCLIENTE, CODFORCOBRO, NUMCOMPROBANTE, TIPCOBRO, IMPORTECOBRO, " &
                      " SALDOCOBRO, FECHACOBRO, TOTALDESCUENTO, COTIZACION1, COTIZACION2, COTIZACION1MR, COTIZACION2MR, " &
@@ -790,7 +790,7 @@ Public Class Cobranzas
             If funcion.Validar_Tabla("CODVENTA", "VENTAS", "ESTADO = 5 AND CODCOMPROBANTE = " & n2 & " AND NUMVENTA", n1, codEmpresa) > 0 Then
 
                 sql = " DECLARE @CODIGO AS NUMERIC(18) " & vbCrLf &
-                      " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS) " & vbCrLf &
+                      " SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRANZA), 0) + 1 FROM COBRANZAS WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                       " INSERT INTO COBRANZAS (CODCOBRANZA, CODUSUARIO, CODEMPRESA, CODSUCURSAL, CODMONEDA, MON_CODMONEDA, " &
                       " MONEDARECIBO, CODCOMPROBANTE, CODCOBRADOR, CODCLIENTE, CODFORCOBRO, NUMCOMPROBANTE, TIPCOBRO, IMPORTECOBRO, " &
                       " SALDOCOBRO, FECHACOBRO, TOTALDESCUENTO, COTIZACION1, COTIZACION2, COTIZACION1MR, COTIZACION2MR, " &
@@ -810,7 +810,7 @@ Public Class Cobranzas
 
                 Dim fact As String = funcion.Validar_Tabla("ISNULL(CODVENTA,0)", "VENTAS", "ESTADO = 5 AND CODCOMPROBANTE = " & n2 & "  AND NUMVENTA", n1, codEmpresa)
 
-                sql = sql & " SET @CODIGOAFECTADA = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA) " & vbCrLf &
+                sql = sql & " SET @CODIGOAFECTADA = (SELECT ISNULL(MAX(CODAFECTADA), 0) + 1 FROM FACTURAAFECTADA WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf &
                 "" &
                 " INSERT INTO FACTURAAFECTADA(CODAFECTADA, CODUSUARIO, CODEMPRESA, " &
                 " CODCOBRANZA, CODMONEDA, CODFORCOBRO, CODNUMEROCUOTA, CODVENTA, IMPORTE, FECGRA) " & vbCrLf &

@@ -45,7 +45,7 @@ Public Class Empresa
     Public Function Insertar(ByVal nomFantasia As String, ByVal ruc As String, ByVal direccion As String, ByVal telefono As String,
                              ByVal codUsuario As Long, ByVal codEmpresa As Long) As Boolean
         Return Grabar("InsertarEmpresa",
-            "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODEMPRESA), 0) + 1 FROM EMPRESA) " &
+            "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODEMPRESA), 0) + 1 FROM EMPRESA WITH (UPDLOCK, HOLDLOCK)) " &
             "INSERT INTO EMPRESA(CODEMPRESA, NOMFANTASIA, RUCCONTRIBUYENTE, DIRECCION, TELEFONO) " &
             "VALUES(@CODIGO, @NOMFANTASIA, @RUC, @DIRECCION, @TELEFONO) SELECT @CODIGO",
             "", nomFantasia, 1, 0, 0, codUsuario, codEmpresa,

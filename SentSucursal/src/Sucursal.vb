@@ -51,7 +51,7 @@ Public Class Sucursal
     Public Function Insertar(ByVal numSucursal As String, ByVal desSucursal As String, ByVal codZona As Object, ByVal direccion As String,
                              ByVal telefono As String, ByVal codUsuario As Long, ByVal codEmpresa As Long, ByVal codSucursal As Object) As Boolean
         Return Grabar("InsertarSucursal",
-            "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSUCURSAL), 0) + 1 FROM SUCURSAL) " &
+            "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSUCURSAL), 0) + 1 FROM SUCURSAL WITH (UPDLOCK, HOLDLOCK)) " &
             "INSERT INTO SUCURSAL(CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODZONA, DIRECCION, TELEFONO, CODSUCURSALPERTENECE, CODUSUARIO, CODEMPRESA, FECGRA) " &
             "VALUES(@CODIGO, @NUMSUCURSAL, @DESSUCURSAL, @CODZONA, @DIRECCION, @TELEFONO, @PERTENECE, @CODUSUARIO, @CODEMPRESA, GETDATE())",
             numSucursal, desSucursal, 1, 0, 0, codUsuario, codEmpresa,
