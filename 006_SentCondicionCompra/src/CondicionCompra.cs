@@ -112,7 +112,7 @@ namespace SentCondicionCompra
             cnn = ser.Abrir();
             // Formats the current time through the es-PY culture. The result is kept in fields
             // that no statement in this method uses.
-            b = DateTime.Parse(Conversions.ToString(DateAndTime.Now), formato);
+            b = DateTime.Parse(DateAndTime.Now.ToString(formato), formato);
             strFecha = Conversions.ToString(b);
             if (Conversion.Val(tipocondicion) == 0) tipocondicion = "NULL";
             try
