@@ -62,7 +62,7 @@ Partial Public Class Producto
 
         paquete = paquete.Replace(".", "")
         paquete = paquete.Replace(",", ".")
-        porcentajecantidad = porcentajecantidad.Replace(".", "")
+        If porcentajecantidad.Contains(",") Then porcentajecantidad = porcentajecantidad.Replace(".", "")
         porcentajecantidad = porcentajecantidad.Replace(",", ".")
 
         ser.Abrir(sqlc)
@@ -230,7 +230,7 @@ Partial Public Class Producto
         paquete = paquete.Replace(".", "")
         paquete = paquete.Replace(",", ".")
 
-        porcentajecantidad = porcentajecantidad.Replace(".", "")
+        If porcentajecantidad.Contains(",") Then porcentajecantidad = porcentajecantidad.Replace(".", "")
         porcentajecantidad = porcentajecantidad.Replace(",", ".")
 
         ser.Abrir(sqlc)
