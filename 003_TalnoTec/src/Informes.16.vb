@@ -140,7 +140,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                dr2.Close()
+                                If dr2 IsNot Nothing Then dr2.Close()
                             End Try
                         ElseIf dr.Item("CODLINEA") = ESN Then
                             sqlRango = ""
@@ -169,7 +169,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                dr2.Close()
+                                If dr2 IsNot Nothing Then dr2.Close()
                             End Try
                         ElseIf dr.Item("CODLINEA") = SIMCARD Then
                             sqlRango = ""
@@ -196,7 +196,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                dr2.Close()
+                                If dr2 IsNot Nothing Then dr2.Close()
                             End Try
 
                         Else

@@ -115,7 +115,7 @@ Public Class Informes
             MsgBox(ex.ToString)
         Finally
             ' The reader is closed here before the connection.
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
         Return ds

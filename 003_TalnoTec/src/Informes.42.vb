@@ -234,7 +234,7 @@ Partial Public Class Informes
             ' Errors only show a message box. The dataset is still returned, possibly half filled.
             MsgBox(ex.ToString)
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
 

@@ -134,7 +134,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                DR1.Close()
+                                If DR1 IsNot Nothing Then DR1.Close()
 
                             End Try
                         ElseIf dr.Item("CODLINEA") = ESN Then
@@ -171,7 +171,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                DR1.Close()
+                                If DR1 IsNot Nothing Then DR1.Close()
 
                             End Try
                         ElseIf dr.Item("CODLINEA") = SIMCARD Then
@@ -200,7 +200,7 @@ Partial Public Class Informes
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
                             Finally
-                                DR1.Close()
+                                If DR1 IsNot Nothing Then DR1.Close()
                             End Try
                         Else
 

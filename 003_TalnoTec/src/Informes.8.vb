@@ -54,7 +54,7 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
 
         End Try
 
@@ -212,7 +212,7 @@ Partial Public Class Informes
             MsgBox(ex.ToString)
         Finally
             cmd.Parameters.Clear()
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
         End Try
         ' These header lines depend on values read in the detail loop, so they can only be added
         ' after it.

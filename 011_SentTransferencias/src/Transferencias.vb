@@ -765,7 +765,7 @@ Public Class Transferencias
         Catch ex As Exception
             Return 0
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
     End Function

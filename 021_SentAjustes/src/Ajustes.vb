@@ -720,7 +720,7 @@ Public Class Ajustes
             Return 0
         Finally
             ' The reader is closed in Finally because the returns above leave from inside the Try.
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
     End Function
