@@ -417,7 +417,7 @@ Partial Public Class Informes
             MsgBox(ex.ToString)
 
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
 
         Return ds

@@ -410,7 +410,7 @@ Partial Public Class Informes
                 MsgBox(ex.ToString)
             End Try
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
 
         Return ds

@@ -349,7 +349,7 @@ Partial Public Class Informes
             MsgBox(ex.ToString)
 
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
 
         Return ds

@@ -377,6 +377,8 @@ Public Class Cobranzas
                 End If
             End Try
             Return False
+        Finally
+            ser.Cerrar(sqlc)
         End Try
         Return True
     End Function
@@ -626,6 +628,8 @@ Public Class Cobranzas
                 End If
             End Try
             Return False
+        Finally
+            ser.Cerrar(sqlc)
         End Try
         Return True
     End Function
@@ -697,6 +701,8 @@ Public Class Cobranzas
                 End If
             End Try
             Return False
+        Finally
+            ser.Cerrar(sqlc)
         End Try
         Return True
     End Function
@@ -842,6 +848,8 @@ Public Class Cobranzas
                 End If
             End Try
             Return False
+        Finally
+            ser.Cerrar(sqlc)
         End Try
 
         Return True
