@@ -76,35 +76,27 @@ namespace SenSubCategoria
                 // insert.
                 auditoria.InsertarTabla(producto1 ?? "", codigo, descripcion, 1, 0, 0, codUsuario, codEmpresa, cmd);
                 myTrans.Commit();
-                var argresult = true;
-                return argresult;
+                return true;
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 try
                 {
                     myTrans.Rollback("InsertarSubCategoria");
                 }
                 catch (Exception ex3)
                 {
-                    ProjectData.SetProjectError(ex3);
                     // When rollback itself throws while the transaction still holds a connection,
                     // false is returned at once; either way the caller only sees false and the
                     // exception is discarded.
                     if (!(myTrans.Connection is null))
                     {
-                        var argresult = false;
-                        ProjectData.ClearProjectError();
-                        return argresult;
+                        return false;
                     }
 
-                    ProjectData.ClearProjectError();
                 }
 
-                var result = false;
-                ProjectData.ClearProjectError();
-                return result;
+                return false;
             }
             finally
             {
@@ -134,36 +126,27 @@ namespace SenSubCategoria
                 // Flags 0, 1, 0 record a modification in the audit trail.
                 auditoria.InsertarTabla(producto1 ?? "", numcodigo, descripcion, 0, 1, 0, codUsuario, codEmpresa, cmd);
                 myTrans.Commit();
-                var argresult = true;
-                return argresult;
+                return true;
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
                 try
                 {
                     myTrans.Rollback("ModificarSubCategoria");
                 }
                 catch (Exception ex3)
                 {
-                    ProjectData.SetProjectError(ex3);
                     if (!(myTrans.Connection is null))
                     {
-                        var argresult = false;
-                        ProjectData.ClearProjectError();
-                        return argresult;
+                        return false;
                     }
 
-                    ProjectData.ClearProjectError();
                 }
 
                 // Unlike Insertar and Eliminar, a failed modification shows the full exception
                 // text in a message box before returning false.
-                Interaction.MsgBox(ex2.ToString());
-                var result = false;
-                ProjectData.ClearProjectError();
-                return result;
+                Interaction.MsgBox(ex.ToString());
+                return false;
             }
             finally
             {
@@ -189,32 +172,24 @@ namespace SenSubCategoria
                 // because the row is already gone.
                 auditoria.InsertarTabla(producto1 ?? "", numcodigo, descripcion, 0, 0, 1, codUsuario, codEmpresa, cmd);
                 myTrans.Commit();
-                var argresult = true;
-                return argresult;
+                return true;
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 try
                 {
                     myTrans.Rollback("EliminarSubCategoria");
                 }
                 catch (Exception ex3)
                 {
-                    ProjectData.SetProjectError(ex3);
                     if (!(myTrans.Connection is null))
                     {
-                        var argresult = false;
-                        ProjectData.ClearProjectError();
-                        return argresult;
+                        return false;
                     }
 
-                    ProjectData.ClearProjectError();
                 }
 
-                var result = false;
-                ProjectData.ClearProjectError();
-                return result;
+                return false;
             }
             finally
             {
@@ -243,8 +218,6 @@ namespace SenSubCategoria
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                ProjectData.ClearProjectError();
             }
             finally
             {
@@ -274,8 +247,6 @@ namespace SenSubCategoria
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                ProjectData.ClearProjectError();
             }
             finally
             {

@@ -64,7 +64,7 @@ namespace SentCategoria
                 // The audit row is written through the same command, so it joins this transaction
                 // and is rolled back with the category if either step throws. The flags 1,0,0 mark
                 // an insert; Modificar passes 0,1,0 and Eliminar 0,0,1.
-                auditoria.InsertarTabla(producto1 ?? "" ?? "", codigo, descripcion, 1, 0, 0,
+                auditoria.InsertarTabla(producto1 ?? "", codigo, descripcion, 1, 0, 0,
                                                    codUsuario, codEmpresa, cmd);
                 myTrans.Commit();
 
@@ -112,7 +112,7 @@ namespace SentCategoria
                 cmd.ExecuteNonQuery();
                 cmd.Parameters.Clear();
 
-                auditoria.InsertarTabla(producto1 ?? "" ?? "", numcodigo, descripcion, 0, 1, 0,
+                auditoria.InsertarTabla(producto1 ?? "", numcodigo, descripcion, 0, 1, 0,
                                                    codUsuario, codEmpresa, cmd);
                 myTrans.Commit();
 
@@ -155,7 +155,7 @@ namespace SentCategoria
                 // its statement, and this text uses none.
                 cmd.ExecuteNonQuery();
 
-                auditoria.InsertarTabla(producto1 ?? "" ?? "", numcodigo, descripcion, 0, 0, 1,
+                auditoria.InsertarTabla(producto1 ?? "", numcodigo, descripcion, 0, 0, 1,
                                                    codUsuario, codEmpresa, cmd);
                 myTrans.Commit();
 

@@ -71,7 +71,7 @@ public class Ciudad
             cmd.Parameters.Clear();
             // A null description is sent as an empty string. Upper-casing is done by the server
             // through UPPER, not in C#.
-            cmd.Parameters.AddWithValue("@DESCRIPCION", (object)descripcion ?? "");
+            cmd.Parameters.AddWithValue("@DESCRIPCION", descripcion ?? "");
             cmd.Parameters.AddWithValue("@CODDEPARTAMENTO", codDepartamento == "NULL" ? DBNull.Value : (object)codDepartamento);
             cmd.ExecuteNonQuery();
             // The parameters are cleared because the same command object goes to the audit call
@@ -119,7 +119,7 @@ public class Ciudad
                 + "WHERE CODCIUDAD = " + codigo;
             cmd.CommandText = sql;
             cmd.Parameters.Clear();
-            cmd.Parameters.AddWithValue("@DESCRIPCION", (object)descripcion ?? "");
+            cmd.Parameters.AddWithValue("@DESCRIPCION", descripcion ?? "");
             cmd.Parameters.AddWithValue("@CODDEPARTAMENTO", codDepartamento == "NULL" ? DBNull.Value : (object)codDepartamento);
             cmd.ExecuteNonQuery();
             cmd.Parameters.Clear();
@@ -288,7 +288,7 @@ public class Ciudad
                 + "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @CODIGO, UPPER(@DESCRIPCION), NULL " + ", @CODZONA" + ", " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE() )";
             cmd.CommandText = sql;
             cmd.Parameters.Clear();
-            cmd.Parameters.AddWithValue("@DESCRIPCION", (object)descripcion ?? "");
+            cmd.Parameters.AddWithValue("@DESCRIPCION", descripcion ?? "");
             // The department value fills CODZONA, while CODDEPARTAMENTO is always written as NULL
             // in this statement.
             cmd.Parameters.AddWithValue("@CODZONA", codDepartamento == "NULL" ? DBNull.Value : (object)codDepartamento);
@@ -330,7 +330,7 @@ public class Ciudad
                 + "WHERE CODCIUDAD = " + codigo;
             cmd.CommandText = sql;
             cmd.Parameters.Clear();
-            cmd.Parameters.AddWithValue("@DESCRIPCION", (object)descripcion ?? "");
+            cmd.Parameters.AddWithValue("@DESCRIPCION", descripcion ?? "");
             // Same mapping as in InsertarOtro: "0" from the caller ends up as a database NULL in
             // CODZONA.
             cmd.Parameters.AddWithValue("@CODZONA", codDepartamento == "NULL" ? DBNull.Value : (object)codDepartamento);

@@ -143,7 +143,6 @@ namespace SentClientes
 			}
 			catch (Exception projectError)
 			{
-				ProjectData.SetProjectError(projectError);
 				Exception ex = projectError;
 				try
 				{
@@ -153,19 +152,15 @@ namespace SentClientes
 				}
 				catch (Exception projectError2)
 				{
-					ProjectData.SetProjectError(projectError2);
 					// If the rollback itself fails while the transaction still has a connection,
 					// the method returns false without showing any message. Otherwise the original
 					// error is shown.
 					if (myTrans.Connection != null)
 					{
-						ProjectData.ClearProjectError();
 						return false;
 					}
-					ProjectData.ClearProjectError();
 				}
 				Interaction.MsgBox(ex.ToString());
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			finally
@@ -263,7 +258,6 @@ namespace SentClientes
 			}
 			catch (Exception projectError)
 			{
-				ProjectData.SetProjectError(projectError);
 				Exception ex = projectError;
 				try
 				{
@@ -271,16 +265,12 @@ namespace SentClientes
 				}
 				catch (Exception projectError2)
 				{
-					ProjectData.SetProjectError(projectError2);
 					if (myTrans.Connection != null)
 					{
-						ProjectData.ClearProjectError();
 						return false;
 					}
-					ProjectData.ClearProjectError();
 				}
 				Interaction.MsgBox(ex.ToString());
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			finally
@@ -312,7 +302,6 @@ namespace SentClientes
 			}
 			catch (Exception projectError)
 			{
-				ProjectData.SetProjectError(projectError);
 				Exception ex = projectError;
 				try
 				{
@@ -320,16 +309,12 @@ namespace SentClientes
 				}
 				catch (Exception projectError2)
 				{
-					ProjectData.SetProjectError(projectError2);
 					if (myTrans.Connection != null)
 					{
-						ProjectData.ClearProjectError();
 						return false;
 					}
-					ProjectData.ClearProjectError();
 				}
 				Interaction.MsgBox(ex.ToString());
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			finally
@@ -381,7 +366,6 @@ namespace SentClientes
 			}
 			catch (Exception projectError)
 			{
-				ProjectData.SetProjectError(projectError);
 				Exception ex = projectError;
 				try
 				{
@@ -389,16 +373,12 @@ namespace SentClientes
 				}
 				catch (Exception projectError2)
 				{
-					ProjectData.SetProjectError(projectError2);
 					if (myTrans.Connection != null)
 					{
-						ProjectData.ClearProjectError();
 						return false;
 					}
-					ProjectData.ClearProjectError();
 				}
 				Interaction.MsgBox(ex.ToString());
-				ProjectData.ClearProjectError();
 				return false;
 			}
 			finally

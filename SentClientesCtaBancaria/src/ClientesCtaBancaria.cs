@@ -75,7 +75,6 @@ namespace SentClientesCtaBancaria
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 var s = ex;
                 // Errors are shown in a message box and turned into a false return, so callers
                 // only see success or failure.
@@ -86,19 +85,15 @@ namespace SentClientesCtaBancaria
                 }
                 catch (Exception ex2)
                 {
-                    ProjectData.SetProjectError(ex2);
                     // Whether or not the connection is still attached, a failed rollback ends in
                     // returning false; the exception is not rethrown.
                     if (!object.ReferenceEquals(myTrans.Connection, null))
                     {
-                        ProjectData.ClearProjectError();
                         return false;
                     }
 
-                    ProjectData.ClearProjectError();
                 }
 
-                ProjectData.ClearProjectError();
                 return false;
             }
             finally
@@ -135,7 +130,6 @@ namespace SentClientesCtaBancaria
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 var s = ex;
                 Interaction.MsgBox(s.ToString(), MsgBoxStyle.OkOnly);
                 try
@@ -144,20 +138,16 @@ namespace SentClientesCtaBancaria
                 }
                 catch (Exception ex2)
                 {
-                    ProjectData.SetProjectError(ex2);
                     if (!object.ReferenceEquals(myTrans.Connection, null))
                     {
-                        ProjectData.ClearProjectError();
                         return false;
                     }
 
-                    ProjectData.ClearProjectError();
                 }
 
                 // The same error text is shown a second time here after the rollback, unlike in
                 // Insertar.
                 Interaction.MsgBox(s.ToString(), MsgBoxStyle.OkOnly);
-                ProjectData.ClearProjectError();
                 return false;
             }
             finally
@@ -202,7 +192,6 @@ namespace SentClientesCtaBancaria
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 var s = ex;
                 // Unlike Insertar and Modificar, a failed delete shows no message; the caller only
                 // gets false.
@@ -212,17 +201,13 @@ namespace SentClientesCtaBancaria
                 }
                 catch (Exception ex2)
                 {
-                    ProjectData.SetProjectError(ex2);
                     if (!object.ReferenceEquals(myTrans.Connection, null))
                     {
-                        ProjectData.ClearProjectError();
                         return false;
                     }
 
-                    ProjectData.ClearProjectError();
                 }
 
-                ProjectData.ClearProjectError();
                 return false;
             }
             finally
@@ -252,9 +237,7 @@ namespace SentClientesCtaBancaria
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 var s = ex;
-                ProjectData.ClearProjectError();
             }
             finally
             {
@@ -281,9 +264,7 @@ namespace SentClientesCtaBancaria
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 var s = ex;
-                ProjectData.ClearProjectError();
             }
             finally
             {

@@ -71,13 +71,13 @@ namespace SentCobrador {
                 // The command is reused across methods, so parameters left from an earlier call
                 // must be cleared before adding new ones.
                 cmd.Parameters.Clear();
-                cmd.Parameters.AddWithValue("@NUMCOBRADOR", (object)codigo ?? "");
-                cmd.Parameters.AddWithValue("@DESCOBRADOR", (object)descripcion ?? "");
-                cmd.Parameters.AddWithValue("@USUARIO", usuario == "NULL" ? (object)DBNull.Value : (object)usuario ?? "");
+                cmd.Parameters.AddWithValue("@NUMCOBRADOR", codigo ?? "");
+                cmd.Parameters.AddWithValue("@DESCOBRADOR", descripcion ?? "");
+                cmd.Parameters.AddWithValue("@USUARIO", usuario == "NULL" ? (object)DBNull.Value : usuario ?? "");
                 cmd.Parameters.AddWithValue("@PORCENCOMI", porcencomi);
                 cmd.Parameters.AddWithValue("@NROPLANILLA", nroplanilla);
                 cmd.Parameters.AddWithValue("@NROCUENTA", nrocuenta);
-                cmd.Parameters.AddWithValue("@ESTADOCOBRADOR", (object)estadocobrador ?? "");
+                cmd.Parameters.AddWithValue("@ESTADOCOBRADOR", estadocobrador ?? "");
                 cmd.ExecuteNonQuery();
                 // The audit call gets this same command, which carries the open transaction.
                 // Clearing the parameters lets it add its own, and its row then commits or rolls
@@ -138,12 +138,12 @@ namespace SentCobrador {
                         "WHERE CODCOBRADOR = " + codigo + "";
                 cmd.CommandText = sql;
                 cmd.Parameters.Clear();
-                cmd.Parameters.AddWithValue("@DESCOBRADOR", (object)descripcion ?? "");
+                cmd.Parameters.AddWithValue("@DESCOBRADOR", descripcion ?? "");
                 cmd.Parameters.AddWithValue("@PORCENCOMI", porcencomi);
                 cmd.Parameters.AddWithValue("@NROPLANILLA", nroplanilla);
                 cmd.Parameters.AddWithValue("@NROCUENTA", nrocuenta);
-                cmd.Parameters.AddWithValue("@ESTADOCOBRADOR", (object)estadocobrador ?? "");
-                cmd.Parameters.AddWithValue("@USUARIO", usuario == "NULL" ? (object)DBNull.Value : (object)usuario ?? "");
+                cmd.Parameters.AddWithValue("@ESTADOCOBRADOR", estadocobrador ?? "");
+                cmd.Parameters.AddWithValue("@USUARIO", usuario == "NULL" ? (object)DBNull.Value : usuario ?? "");
                 cmd.ExecuteNonQuery();
                 cmd.Parameters.Clear();
 
@@ -302,8 +302,8 @@ namespace SentCobrador {
                     "VALUES(@CODIGO, UPPER(@NUMCHOFER), UPPER(@DESCHOFER), " + codUsuario + ", " + codEmpresa + ", GETDATE())";
                 cmd.CommandText = sql;
                 cmd.Parameters.Clear();
-                cmd.Parameters.AddWithValue("@NUMCHOFER", (object)codigo ?? "");
-                cmd.Parameters.AddWithValue("@DESCHOFER", (object)descripcion ?? "");
+                cmd.Parameters.AddWithValue("@NUMCHOFER", codigo ?? "");
+                cmd.Parameters.AddWithValue("@DESCHOFER", descripcion ?? "");
                 cmd.ExecuteNonQuery();
                 cmd.Parameters.Clear();
 
@@ -359,7 +359,7 @@ namespace SentCobrador {
                         "WHERE CODCHOFER = " + codigo + "";
                 cmd.CommandText = sql;
                 cmd.Parameters.Clear();
-                cmd.Parameters.AddWithValue("@DESCHOFER", (object)descripcion ?? "");
+                cmd.Parameters.AddWithValue("@DESCHOFER", descripcion ?? "");
                 cmd.ExecuteNonQuery();
                 cmd.Parameters.Clear();
 

@@ -91,10 +91,8 @@ namespace SentContactoC
 				myTrans.Commit();
 				return true;
 			}
-			catch (Exception exc)
+			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(exc);
-				Exception ex = exc;
 				try
 				{
 					// Rolling back by the savepoint name given to BeginTransaction undoes
@@ -103,19 +101,13 @@ namespace SentContactoC
 				}
 				catch (SqlException sqlExc)
 				{
-					ProjectData.SetProjectError(sqlExc);
 					SqlException ex2 = sqlExc;
 					if (myTrans.Connection != null)
 					{
-						bool result = false;
-						ProjectData.ClearProjectError();
-						return result;
+						return false;
 					}
-					ProjectData.ClearProjectError();
 				}
-				bool result2 = false;
-				ProjectData.ClearProjectError();
-				return result2;
+				return false;
 			}
 			finally
 			{
@@ -143,10 +135,7 @@ namespace SentContactoC
 			}
 			catch (Exception exc)
 			{
-				ProjectData.SetProjectError(exc);
-				bool result = false;
-				ProjectData.ClearProjectError();
-				return result;
+				return false;
 			}
 			finally
 			{
@@ -175,10 +164,7 @@ namespace SentContactoC
 			}
 			catch (Exception exc)
 			{
-				ProjectData.SetProjectError(exc);
-				bool result = false;
-				ProjectData.ClearProjectError();
-				return result;
+				return false;
 			}
 			finally
 			{

@@ -120,8 +120,6 @@ namespace SentProveedor
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
                 try
                 {
                     // Roll back using the same name given to BeginTransaction.
@@ -129,19 +127,15 @@ namespace SentProveedor
                 }
                 catch (Exception ex2)
                 {
-                    ProjectData.SetProjectError(ex2);
                     // If rollback fails while the transaction still has a connection, return false
                     // without a message; otherwise fall through and show the original error.
                     if (myTrans.Connection is object)
                     {
-                        ProjectData.ClearProjectError();
                         return false;
                     }
-                    ProjectData.ClearProjectError();
                 }
 
-                Interaction.MsgBox(exception.ToString(), MsgBoxStyle.OkOnly);
-                ProjectData.ClearProjectError();
+                Interaction.MsgBox(ex.ToString(), MsgBoxStyle.OkOnly);
                 return false;
             }
             finally
@@ -206,25 +200,19 @@ namespace SentProveedor
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
                 try
                 {
                     myTrans.Rollback("ModificarProveedor");
                 }
                 catch (Exception ex2)
                 {
-                    ProjectData.SetProjectError(ex2);
                     if (myTrans.Connection is object)
                     {
-                        ProjectData.ClearProjectError();
                         return false;
                     }
-                    ProjectData.ClearProjectError();
                 }
 
-                Interaction.MsgBox(exception.ToString(), MsgBoxStyle.OkOnly);
-                ProjectData.ClearProjectError();
+                Interaction.MsgBox(ex.ToString(), MsgBoxStyle.OkOnly);
                 return false;
             }
             finally
@@ -256,25 +244,19 @@ namespace SentProveedor
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
                 try
                 {
                     myTrans.Rollback("EliminarProveedor");
                 }
                 catch (Exception ex2)
                 {
-                    ProjectData.SetProjectError(ex2);
                     if (myTrans.Connection is object)
                     {
-                        ProjectData.ClearProjectError();
                         return false;
                     }
-                    ProjectData.ClearProjectError();
                 }
 
                 // La eliminacion es por FK por eso no se muestra mensaje
-                ProjectData.ClearProjectError();
                 return false;
             }
             finally
@@ -304,10 +286,7 @@ namespace SentProveedor
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
                 // On failure the error is swallowed and the table comes back empty.
-                ProjectData.ClearProjectError();
             }
             finally
             {
@@ -334,10 +313,7 @@ namespace SentProveedor
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
-                Interaction.MsgBox(exception.ToString(), MsgBoxStyle.OkOnly);
-                ProjectData.ClearProjectError();
+                Interaction.MsgBox(ex.ToString(), MsgBoxStyle.OkOnly);
             }
             finally
             {
@@ -364,10 +340,7 @@ namespace SentProveedor
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
                 // Errors are swallowed and yield an empty table.
-                ProjectData.ClearProjectError();
             }
             finally
             {
@@ -396,10 +369,7 @@ namespace SentProveedor
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception exception = ex;
-                Interaction.MsgBox(exception.ToString(), MsgBoxStyle.OkOnly);
-                ProjectData.ClearProjectError();
+                Interaction.MsgBox(ex.ToString(), MsgBoxStyle.OkOnly);
             }
             finally
             {

@@ -104,7 +104,6 @@ namespace SentVendedor
             }
             catch (Exception e)
             {
-                ProjectData.SetProjectError(e);
                 Object e2 = e;
                 Interaction.MsgBox(e2.ToString(), MsgBoxStyle.OkOnly, null);
                 try
@@ -115,15 +114,11 @@ namespace SentVendedor
                 }
                 catch (Exception ex)
                 {
-                    ProjectData.SetProjectError(ex);
                     if (myTrans.Connection != null)
                     {
-                        ProjectData.ClearProjectError();
                         return false;
                     }
-                    ProjectData.ClearProjectError();
                 }
-                ProjectData.ClearProjectError();
                 return false;
             }
             finally
@@ -183,7 +178,6 @@ namespace SentVendedor
             }
             catch (Exception e)
             {
-                ProjectData.SetProjectError(e);
                 Object e2 = e;
                 // Here the rollback runs before the message box, so the error dialog does not hold
                 // the transaction open. Insertar and Eliminar show the box first.
@@ -193,16 +187,12 @@ namespace SentVendedor
                 }
                 catch (Exception ex)
                 {
-                    ProjectData.SetProjectError(ex);
                     if (myTrans.Connection != null)
                     {
-                        ProjectData.ClearProjectError();
                         return false;
                     }
-                    ProjectData.ClearProjectError();
                 }
                 Interaction.MsgBox(e2.ToString(), MsgBoxStyle.OkOnly, null);
-                ProjectData.ClearProjectError();
                 return false;
             }
             finally
@@ -233,7 +223,6 @@ namespace SentVendedor
             }
             catch (Exception e)
             {
-                ProjectData.SetProjectError(e);
                 Object e2 = e;
                 Interaction.MsgBox(e2.ToString(), MsgBoxStyle.OkOnly, null);
                 try
@@ -242,15 +231,11 @@ namespace SentVendedor
                 }
                 catch (Exception ex)
                 {
-                    ProjectData.SetProjectError(ex);
                     if (myTrans.Connection != null)
                     {
-                        ProjectData.ClearProjectError();
                         return false;
                     }
-                    ProjectData.ClearProjectError();
                 }
-                ProjectData.ClearProjectError();
                 return false;
             }
             finally
@@ -278,10 +263,7 @@ namespace SentVendedor
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception e = ex;
 
-                ProjectData.ClearProjectError();
             }
             finally
             {
@@ -345,11 +327,8 @@ namespace SentVendedor
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception e = ex;
 
-                Interaction.MsgBox(e.ToString(), MsgBoxStyle.OkOnly, null);
-                ProjectData.ClearProjectError();
+                Interaction.MsgBox(ex.ToString(), MsgBoxStyle.OkOnly, null);
             }
             finally
             {

@@ -67,18 +67,16 @@ namespace sentTipoListaPrecio
                 myTrans.Commit();
                 return true;
             }
-            catch (Exception exc)
+            catch (Exception ex)
             {
                 // On any failure the transaction is rolled back to its named start and false is
                 // returned; the exception itself is not rethrown.
-                Exception ex = exc;
                 try
                 {
                     myTrans.Rollback("InsertarTipoListaPrecio");
                 }
-                catch (Exception exc2)
+                catch (Exception ex2)
                 {
-                    Exception ex2 = exc2;
                     // Both branches return false, so a failed rollback gives the same result to
                     // the caller as a successful one.
                     if (myTrans.Connection != null)
@@ -116,16 +114,14 @@ namespace sentTipoListaPrecio
                 myTrans.Commit();
                 return true;
             }
-            catch (Exception exc)
+            catch (Exception ex)
             {
-                Exception ex = exc;
                 try
                 {
                     myTrans.Rollback("ModificarTipoListaPrecio");
                 }
-                catch (Exception exc2)
+                catch (Exception ex2)
                 {
-                    Exception ex2 = exc2;
                     if (myTrans.Connection != null)
                     {
                         return false;
@@ -161,16 +157,14 @@ namespace sentTipoListaPrecio
                 myTrans.Commit();
                 return true;
             }
-            catch (Exception exc)
+            catch (Exception ex)
             {
-                Exception ex = exc;
                 try
                 {
                     myTrans.Rollback("EliminarTipoListaPrecio");
                 }
-                catch (Exception exc2)
+                catch (Exception ex2)
                 {
-                    Exception ex2 = exc2;
                     if (myTrans.Connection != null)
                     {
                         return false;
@@ -201,9 +195,8 @@ namespace sentTipoListaPrecio
                 da = new System.Data.SqlClient.SqlDataAdapter(cmd);
                 da.Fill(dtCodigo);
             }
-            catch (Exception exc)
+            catch (Exception ex)
             {
-                Exception ex = exc;
             }
             finally
             {
@@ -229,9 +222,8 @@ namespace sentTipoListaPrecio
                 da = new System.Data.SqlClient.SqlDataAdapter(cmd);
                 da.Fill(dtDescripcion);
             }
-            catch (Exception exc)
+            catch (Exception ex)
             {
-                Exception ex = exc;
             }
             finally
             {
