@@ -202,12 +202,12 @@ namespace SenSubCategoria
         /// instance is reused and emptied on each call, so a table returned earlier is cleared by
         /// the next call.
         /// </summary>
-        public DataTable DsRecorrerCodigo(long codigo)
+        public DataTable DsRecorrerCodigo(long codigo_empresa)
         {
             dtCodigo.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT CODSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODEMPRESA = " + Conversions.ToString(codigo) ?? "";
+            sql = "SELECT CODSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa) ?? "";
             try
             {
                 cmd.Connection = sqlc;

@@ -183,7 +183,7 @@ namespace SentCategoria
         /// Lists the CODCATEGORIA keys of one company, the argument being a CODEMPRESA value. On a
         /// query error the table is returned empty.
         /// </summary>
-        public DataTable DsRecorrerCodigo(long codigo)
+        public DataTable DsRecorrerCodigo(long codigo_empresa)
         {
             // Rows are cleared so repeated calls do not append to the previous result; the same
             // DataTable instance is returned each time, so a caller holding an earlier result sees
@@ -191,7 +191,7 @@ namespace SentCategoria
             dtCodigo.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT CODCATEGORIA FROM CATEGORIAPRODUCTO WHERE CODEMPRESA = " + codigo + "";
+            sql = "SELECT CODCATEGORIA FROM CATEGORIAPRODUCTO WHERE CODEMPRESA = " + codigo_empresa + "";
 
             try
             {

@@ -185,14 +185,14 @@ public class Ciudad
     /// Recorrer la Ciudad.
     /// </summary>
     /// <returns>dt</returns>
-    public DataTable DsRecorrerCodigo(long codigo)
+    public DataTable DsRecorrerCodigo(long codigo_empresa)
     {
         // The same DataTable instance is returned on every call, so a caller holding an earlier
         // result sees it replaced. Rows are cleared first so results do not pile up.
         dtCodigo.Rows.Clear();
         ser.Abrir(ref sqlc);
         sql = "";
-        sql = "SELECT CODCIUDAD FROM CIUDAD WHERE CODEMPRESA = " + codigo;
+        sql = "SELECT CODCIUDAD FROM CIUDAD WHERE CODEMPRESA = " + codigo_empresa;
 
         try
         {

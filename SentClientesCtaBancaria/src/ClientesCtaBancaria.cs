@@ -215,7 +215,7 @@ namespace SentClientesCtaBancaria
                 ser.Cerrar(ref sqlc);
             }
         }
-        public DataTable DsRecorrerCodigo(long codigo)
+        public DataTable DsRecorrerCodigo(long codigo_empresa)
         {
             var withBlock = dtCodigo;
             // The same DataTable is reused and returned on every call, so earlier results a caller
@@ -223,9 +223,9 @@ namespace SentClientesCtaBancaria
             withBlock.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            // Returns every client of the company given by codigo, with surname and first name
+            // Returns every client of the company given by codigo_empresa, with surname and first name
             // joined by a space as DESCRIPCION.
-            sql = "SELECT CODCLIENTE, RTRIM(NUMCLIENTE) AS NUMCLIENTE, RTRIM(APELLIDO) + ' ' + RTRIM(NOMBRE) AS DESCRIPCION " + " FROM CLIENTES " + " WHERE CODEMPRESA = " + Conversions.ToString(codigo) + "";
+            sql = "SELECT CODCLIENTE, RTRIM(NUMCLIENTE) AS NUMCLIENTE, RTRIM(APELLIDO) + ' ' + RTRIM(NOMBRE) AS DESCRIPCION " + " FROM CLIENTES " + " WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa) + "";
             try
             {
                 cmd.Connection = sqlc;

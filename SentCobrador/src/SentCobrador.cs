@@ -220,14 +220,14 @@ namespace SentCobrador {
 
 
 
-        public DataTable DsRecorrerCodigo(long codigo) // RETORNA EL CODIGO MANEJADO EN LA APLICACION
+        public DataTable DsRecorrerCodigo(long codigo_empresa) // RETORNA EL CODIGO MANEJADO EN LA APLICACION
         {
             // The same DataTable instance is cleared and refilled on each call, so a table
             // returned earlier changes when this method runs again.
             dtCodigo.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT CODCOBRADOR FROM COBRADOR WHERE CODEMPRESA = " + codigo + ""; 
+            sql = "SELECT CODCOBRADOR FROM COBRADOR WHERE CODEMPRESA = " + codigo_empresa + ""; 
 
             try
             {

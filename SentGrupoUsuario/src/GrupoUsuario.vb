@@ -131,11 +131,11 @@ Public Class GrupoUsuario
     End Function
 
 
-    Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
+    Public Function DsRecorrerCodigo(ByVal codigo_empresa As Long) As DataTable
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
-        sql = "SELECT CODIGO_GRUPO FROM GRUPO_ACCESO WHERE CODEMPRESA = " & codigo & ""
+        sql = "SELECT CODIGO_GRUPO FROM GRUPO_ACCESO WHERE CODEMPRESA = " & codigo_empresa & ""
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql

@@ -132,14 +132,14 @@ namespace SentLinea {
 			}
 			finally { ser.Cerrar(ref sqlc); }
 		}
-		public DataTable DsRecorrerCodigo(long codigo) {
+		public DataTable DsRecorrerCodigo(long codigo_empresa) {
 
 			// The same DataTable instance is reused and returned on every call, so a caller
 			// holding the previous result sees it cleared and refilled.
 			dtCodigo.Rows.Clear();
 			ser.Abrir(ref sqlc);
 			sql = "";
-			sql = "SELECT CODLINEA FROM LINEA " + "WHERE CODEMPRESA = " + Convert.ToString(codigo) + "";
+			sql = "SELECT CODLINEA FROM LINEA " + "WHERE CODEMPRESA = " + Convert.ToString(codigo_empresa) + "";
 
 			try {
 				cmd.Connection = sqlc;

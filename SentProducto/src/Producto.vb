@@ -450,16 +450,15 @@ Partial Public Class Producto
     ''****************************************************************************************************************************************************************************************************************************************************************
     'RECORRER EL DATA GRND PARA CODIGO BARRA
     ''****************************************************************************************************************************************************************************************************************************************************************
-    Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
+    Public Function DsRecorrerCodigo(ByVal codigo_empresa As Long) As DataTable
         ' The same DataTable instance is returned on every call. Clearing it here also empties any
-        ' table a caller kept from an earlier call, and that table is then refilled. The argument
-        ' is compared with CODEMPRESA.
+        ' table a caller kept from an earlier call, and that table is then refilled.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         da = New SqlClient.SqlDataAdapter
 
         sql = ""
-        sql = "SELECT CODPRODUCTO FROM PRODUCTOS WHERE CODEMPRESA = " & codigo & "" & ""
+        sql = "SELECT CODPRODUCTO FROM PRODUCTOS WHERE CODEMPRESA = " & codigo_empresa & "" & ""
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql

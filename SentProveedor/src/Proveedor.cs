@@ -266,7 +266,7 @@ namespace SentProveedor
         }
 
         // Recorremos for Codigo
-        public DataTable DsRecorrerCodigo(long codigo)
+        public DataTable DsRecorrerCodigo(long codigo_empresa)
         {
             // The same DataTable is cleared and returned on every call, so a caller holding an
             // earlier result sees it replaced.
@@ -274,9 +274,8 @@ namespace SentProveedor
             ser.Abrir(ref sqlc);
             da = new SqlDataAdapter();
             sql = "";
-            // Despite its name, codigo is compared with CODEMPRESA: this lists every supplier key
-            // of one company.
-            sql = "SELECT CODPROVEEDOR FROM PROVEEDOR WHERE CODEMPRESA = " + Conversions.ToString(codigo);
+            // Lists every supplier key of one company.
+            sql = "SELECT CODPROVEEDOR FROM PROVEEDOR WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa);
             try
             {
                 cmd.Connection = sqlc;

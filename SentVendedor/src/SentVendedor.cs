@@ -247,13 +247,13 @@ namespace SentVendedor
         /// Returns the staff keys for one company. The same DataTable instance is cleared and
         /// refilled on each call, so a caller holding an earlier result sees it change.
         /// </summary>
-        public System.Data.DataTable DsRecorrerCodigo(long codigo)
+        public System.Data.DataTable DsRecorrerCodigo(long codigo_empresa)
         {
             dtCodigo.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
             sql = "SELECT CODVENDEDOR " +
-                "FROM VENDEDOR WHERE CODEMPRESA = " + Conversions.ToString(codigo) + "";
+                "FROM VENDEDOR WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa) + "";
             try
             {
                 cmd.Connection = sqlc;

@@ -200,16 +200,15 @@ namespace sentFamilia
 			}
 		}
 
-		public DataTable DsRecorrerCodigo(long codigo)
+		public DataTable DsRecorrerCodigo(long codigo_empresa)
 		{
 			// The table is a reused field, so old rows are cleared first; on a query error the
 			// caller receives an empty table rather than an exception.
 			dtCodigo.Rows.Clear();
 			ser.Abrir(ref sqlc);
 			sql = "";
-			// Although the parameter is named codigo, it filters by CODEMPRESA and returns every
-			// family code of that company.
-			sql = ("SELECT CODFAMILIA FROM FAMILIA WHERE CODEMPRESA = " + Conversions.ToString(codigo)) ?? "";
+			// Returns every family code of the company.
+			sql = ("SELECT CODFAMILIA FROM FAMILIA WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa)) ?? "";
 			try
 			{
 				cmd.Connection = sqlc;

@@ -140,13 +140,13 @@ Public Class sentPrecioPrioridad
         End Try
     End Function
 
-    Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
+    Public Function DsRecorrerCodigo(ByVal codigo_empresa As Long) As DataTable
         ' The same DataTable is returned on every call, so a table handed out earlier is emptied
         ' and refilled; a failed query returns it empty.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc) : sql = ""
         sql = "SELECT CODPRIORIDAD FROM PRECIOPRIORIDAD " & _
-            "WHERE CODEMPRESA = " & codigo & ""
+            "WHERE CODEMPRESA = " & codigo_empresa & ""
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql

@@ -182,12 +182,12 @@ namespace sentTipoListaPrecio
         /// The parameter is a company code; all price-list codes of that company are returned. On
         /// error the table is returned empty.
         /// </summary>
-        public System.Data.DataTable DsRecorrerCodigo(long codigo)
+        public System.Data.DataTable DsRecorrerCodigo(long codigo_empresa)
         {
             dtCodigo.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT CODLISTA FROM TIPOLISTA WHERE CODEMPRESA = " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codigo) + "";
+            sql = "SELECT CODLISTA FROM TIPOLISTA WHERE CODEMPRESA = " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codigo_empresa) + "";
             try
             {
                 cmd.Connection = sqlc;

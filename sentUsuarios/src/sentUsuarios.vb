@@ -145,11 +145,11 @@ Public Class sentUsuarios
         End Try
 
     End Function
-    Public Function DsRecorrerCodigo(codigo As Long) As DataTable
+    Public Function DsRecorrerCodigo(codigo_empresa As Long) As DataTable
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
-        sql = "SELECT CODUSUARIO FROM USUARIO WHERE CODEMPRESA = " & codigo & ""
+        sql = "SELECT CODUSUARIO FROM USUARIO WHERE CODEMPRESA = " & codigo_empresa & ""
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql
