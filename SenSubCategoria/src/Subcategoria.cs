@@ -117,7 +117,7 @@ namespace SenSubCategoria
                 sql = "";
                 // Only the description, user and timestamp change; NUMSUBCATEGORIA and CODEMPRESA
                 // keep their stored values, and numcodigo is used only for the audit row.
-                sql = "UPDATE SUBCATEGORIAPRODUCTO SET DESSUBCATEGORIA = UPPER(@DESSUBCATEGORIA), CODUSUARIO = " + Conversions.ToString(codUsuario) + ", FECGRA = GETDATE() WHERE CODSUBCATEGORIA = " + Conversions.ToString(codigo) ?? "";
+                sql = "UPDATE SUBCATEGORIAPRODUCTO SET DESSUBCATEGORIA = UPPER(@DESSUBCATEGORIA), CODUSUARIO = " + Conversions.ToString(codUsuario) + ", FECGRA = GETDATE() WHERE CODSUBCATEGORIA = " + Conversions.ToString(codigo);
                 cmd.CommandText = sql;
                 cmd.Parameters.Clear();
                 cmd.Parameters.AddWithValue("@DESSUBCATEGORIA", descripcion ?? "");
@@ -207,7 +207,7 @@ namespace SenSubCategoria
             dtCodigo.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT CODSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa) ?? "";
+            sql = "SELECT CODSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa);
             try
             {
                 cmd.Connection = sqlc;
@@ -237,7 +237,7 @@ namespace SenSubCategoria
             dtDescripcion.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT RTRIM(NUMSUBCATEGORIA) AS NUMSUBCATEGORIA, RTRIM(DESSUBCATEGORIA) AS DESSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODSUBCATEGORIA = " + Conversions.ToString(codigo) ?? "";
+            sql = "SELECT RTRIM(NUMSUBCATEGORIA) AS NUMSUBCATEGORIA, RTRIM(DESSUBCATEGORIA) AS DESSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODSUBCATEGORIA = " + Conversions.ToString(codigo);
             try
             {
                 cmd.Connection = sqlc;

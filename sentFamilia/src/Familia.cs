@@ -115,7 +115,7 @@ namespace sentFamilia
 				sql = "";
 				// Only the description, user and timestamp change; NUMFAMILIA is kept, and
 				// numcodigo is used only for the audit record.
-				sql = ("UPDATE FAMILIA SET DESFAMILIA = UPPER(@DESFAMILIA), CODUSUARIO = " + Conversions.ToString(codUsuario) + ", FECGRA = GETDATE() WHERE CODFAMILIA = " + Conversions.ToString(codigo)) ?? "";
+				sql = "UPDATE FAMILIA SET DESFAMILIA = UPPER(@DESFAMILIA), CODUSUARIO = " + Conversions.ToString(codUsuario) + ", FECGRA = GETDATE() WHERE CODFAMILIA = " + Conversions.ToString(codigo);
 				cmd.CommandText = sql;
 				cmd.Parameters.Clear();
 				cmd.Parameters.AddWithValue("@DESFAMILIA", descripcion ?? "");
@@ -208,7 +208,7 @@ namespace sentFamilia
 			ser.Abrir(ref sqlc);
 			sql = "";
 			// Returns every family code of the company.
-			sql = ("SELECT CODFAMILIA FROM FAMILIA WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa)) ?? "";
+			sql = "SELECT CODFAMILIA FROM FAMILIA WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa);
 			try
 			{
 				cmd.Connection = sqlc;
@@ -233,7 +233,7 @@ namespace sentFamilia
 			sql = "";
 			// RTRIM strips the trailing padding stored in the columns before the values are
 			// returned.
-			sql = ("SELECT RTRIM(NUMFAMILIA) AS NUMFAMILIA, RTRIM(DESFAMILIA) AS DESFAMILIA FROM FAMILIA WHERE CODFAMILIA = " + Conversions.ToString(codigo)) ?? "";
+			sql = "SELECT RTRIM(NUMFAMILIA) AS NUMFAMILIA, RTRIM(DESFAMILIA) AS DESFAMILIA FROM FAMILIA WHERE CODFAMILIA = " + Conversions.ToString(codigo);
 			try
 			{
 				cmd.Connection = sqlc;
