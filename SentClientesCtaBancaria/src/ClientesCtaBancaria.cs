@@ -217,10 +217,9 @@ namespace SentClientesCtaBancaria
         }
         public DataTable DsRecorrerCodigo(long codigo_empresa)
         {
-            var withBlock = dtCodigo;
             // The same DataTable is reused and returned on every call, so earlier results a caller
             // still holds are cleared and refilled here.
-            withBlock.Rows.Clear();
+            dtCodigo.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
             // Returns every client of the company given by codigo_empresa, with surname and first name
@@ -248,8 +247,7 @@ namespace SentClientesCtaBancaria
         }
         public DataTable DsRecorrerDescripcion(long codempresa, long codigo)
         {
-            var withBlock = dtDescripcion;
-            withBlock.Rows.Clear();
+            dtDescripcion.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
             // The inner join to BANCO means an account row whose bank is missing is left out of
