@@ -204,7 +204,7 @@ ErrHandler:
 
 
         If Len(Dir(PathLibro)) = 0 Then 'Verificamos q el archivo exista
-            MsgBox("El archivo xls que especificó no existe. Verifique la ruta", 16)
+            MsgBox("El archivo xls que especificó no existe. Verifique la ruta", MsgBoxStyle.Critical)
             Exit Sub
         End If
 
