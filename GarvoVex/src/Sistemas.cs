@@ -59,7 +59,7 @@ namespace GarvoVex
             try
             {
                 sql = "";
-                sql = "INSERT INTO SISTEMAS(CODSISTEMAS, CODUSUARIO, CODEMPRESA, NUMSISTEMAS, DESSISTEMAS, " + Constants.vbCrLf + "FECGRA, VERSION)" + Constants.vbCrLf + "VALUES ( " + Conversions.ToString(CodSistemas) + ", " + Conversions.ToString(CodUSU) + ",  " + Conversions.ToString(CodEmpresa) + ", @NUMSISTEMAS, @DESSISTEMAS, GETDATE() ," + Constants.vbCrLf + "@VERSION)";
+                sql = "INSERT INTO SISTEMAS(CODSISTEMAS, CODUSUARIO, CODEMPRESA, NUMSISTEMAS, DESSISTEMAS, " + Constants.vbCrLf + "FECGRA, VERSION)" + Constants.vbCrLf + "VALUES ( " + CodSistemas + ", " + CodUSU + ",  " + CodEmpresa + ", @NUMSISTEMAS, @DESSISTEMAS, GETDATE() ," + Constants.vbCrLf + "@VERSION)";
 
                 cmd.CommandText = sql;
                 cmd.Parameters.AddWithValue("@NUMSISTEMAS", NUMSISTEMAS ?? "");
@@ -115,7 +115,7 @@ namespace GarvoVex
             try
             {
                 sql = "";
-                sql = "DELETE FROM Sistemas WHERE codsistemas = " + Conversions.ToString(codSistemas) + "";
+                sql = "DELETE FROM Sistemas WHERE codsistemas = " + codSistemas + "";
 
                 cmd.CommandText = sql;
                 // Returns true even when no row has that code, since the affected-row count is not
@@ -166,7 +166,7 @@ namespace GarvoVex
                 // Rows are matched by NUMSISTEMAS and company, not by CODSISTEMAS, so every row
                 // sharing that pair is updated, and none if the pair is absent, which still
                 // returns true.
-                sql = "UPDATE SISTEMAS SET DESSISTEMAS = @DESSISTEMAS, CODUSUARIO = " + Conversions.ToString(CodUSU) + ", " + Constants.vbCrLf + "FECGRA = GETDATE (), " + Constants.vbCrLf + "VERSION = @VERSION" + Constants.vbCrLf + "WHERE NUMSISTEMAS = @NUMSISTEMAS AND CODEMPRESA = " + Conversions.ToString(Codigo_De_Empresa) + " ";
+                sql = "UPDATE SISTEMAS SET DESSISTEMAS = @DESSISTEMAS, CODUSUARIO = " + CodUSU + ", " + Constants.vbCrLf + "FECGRA = GETDATE (), " + Constants.vbCrLf + "VERSION = @VERSION" + Constants.vbCrLf + "WHERE NUMSISTEMAS = @NUMSISTEMAS AND CODEMPRESA = " + Codigo_De_Empresa + " ";
 
                 cmd.CommandText = sql;
                 cmd.Parameters.AddWithValue("@DESSISTEMAS", DESSISTEMAS ?? "");
@@ -211,7 +211,7 @@ namespace GarvoVex
             sql = "";
             // Returns only the keys, ordered by NUMSISTEMAS; callers fetch each row's details
             // through DsRecorrerDescripcion.
-            sql = "SELECT CODSISTEMAS FROM SISTEMAS WHERE CODEMPRESA = " + Conversions.ToString(Codigo_De_Empresa) + " ORDER BY NUMSISTEMAS";
+            sql = "SELECT CODSISTEMAS FROM SISTEMAS WHERE CODEMPRESA = " + Codigo_De_Empresa + " ORDER BY NUMSISTEMAS";
             da = new SqlDataAdapter(sql, cnn);
             ds = new DataSet();
             da.Fill(ds);
@@ -229,7 +229,7 @@ namespace GarvoVex
             sql = "";
             // ISNULL turns a missing version into an empty string, so NROVERSION is never DBNull;
             // a null NUMSISTEMAS or DESSISTEMAS still comes back as DBNull.
-            sql = "SELECT RTRIM(S.NUMSISTEMAS) AS NUMSISTEMAS, RTRIM(S.DESSISTEMAS) AS DESSISTEMAS, " + Constants.vbCrLf + " RTRIM(ISNULL(S.VERSION, '')) AS NROVERSION" + Constants.vbCrLf + " FROM SISTEMAS S WHERE  S.CODSISTEMAS = " + Conversions.ToString(Codigo_De_Sistemas) + " ";
+            sql = "SELECT RTRIM(S.NUMSISTEMAS) AS NUMSISTEMAS, RTRIM(S.DESSISTEMAS) AS DESSISTEMAS, " + Constants.vbCrLf + " RTRIM(ISNULL(S.VERSION, '')) AS NROVERSION" + Constants.vbCrLf + " FROM SISTEMAS S WHERE  S.CODSISTEMAS = " + Codigo_De_Sistemas + " ";
             da = new SqlDataAdapter(sql, cnn);
             ds = new DataSet();
             da.Fill(ds);

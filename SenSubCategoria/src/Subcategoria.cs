@@ -64,7 +64,7 @@ namespace SenSubCategoria
                 // The new key is MAX(CODSUBCATEGORIA) + 1 over the whole table, not per company,
                 // and 1 when the table is empty; the locked read makes a concurrent insert wait
                 // for this one.
-                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSUBCATEGORIA), 0) + 1 FROM SUBCATEGORIAPRODUCTO WITH (UPDLOCK, HOLDLOCK)) INSERT INTO SUBCATEGORIAPRODUCTO(CODSUBCATEGORIA, NUMSUBCATEGORIA, DESSUBCATEGORIA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMSUBCATEGORIA), UPPER(@DESSUBCATEGORIA), " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE())";
+                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODSUBCATEGORIA), 0) + 1 FROM SUBCATEGORIAPRODUCTO WITH (UPDLOCK, HOLDLOCK)) INSERT INTO SUBCATEGORIAPRODUCTO(CODSUBCATEGORIA, NUMSUBCATEGORIA, DESSUBCATEGORIA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMSUBCATEGORIA), UPPER(@DESSUBCATEGORIA), " + codUsuario + ", " + codEmpresa + ", GETDATE())";
                 cmd.CommandText = sql;
                 cmd.Parameters.Clear();
                 cmd.Parameters.AddWithValue("@NUMSUBCATEGORIA", codigo ?? "");
@@ -117,7 +117,7 @@ namespace SenSubCategoria
                 sql = "";
                 // Only the description, user and timestamp change; NUMSUBCATEGORIA and CODEMPRESA
                 // keep their stored values, and numcodigo is used only for the audit row.
-                sql = "UPDATE SUBCATEGORIAPRODUCTO SET DESSUBCATEGORIA = UPPER(@DESSUBCATEGORIA), CODUSUARIO = " + Conversions.ToString(codUsuario) + ", FECGRA = GETDATE() WHERE CODSUBCATEGORIA = " + Conversions.ToString(codigo);
+                sql = "UPDATE SUBCATEGORIAPRODUCTO SET DESSUBCATEGORIA = UPPER(@DESSUBCATEGORIA), CODUSUARIO = " + codUsuario + ", FECGRA = GETDATE() WHERE CODSUBCATEGORIA = " + codigo;
                 cmd.CommandText = sql;
                 cmd.Parameters.Clear();
                 cmd.Parameters.AddWithValue("@DESSUBCATEGORIA", descripcion ?? "");
@@ -165,7 +165,7 @@ namespace SenSubCategoria
                 sql = "";
                 // Deletes by the internal key only; if no row matches, nothing is deleted yet the
                 // audit row is still written and true is returned.
-                sql = "DELETE FROM SUBCATEGORIAPRODUCTO WHERE CODSUBCATEGORIA = " + Conversions.ToString(codigo) + " ";
+                sql = "DELETE FROM SUBCATEGORIAPRODUCTO WHERE CODSUBCATEGORIA = " + codigo + " ";
                 cmd.CommandText = sql;
                 cmd.ExecuteNonQuery();
                 // Flags 0, 0, 1 record a deletion; the number and description come from the caller
@@ -207,7 +207,7 @@ namespace SenSubCategoria
             dtCodigo.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT CODSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa);
+            sql = "SELECT CODSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODEMPRESA = " + codigo_empresa;
             try
             {
                 cmd.Connection = sqlc;
@@ -237,7 +237,7 @@ namespace SenSubCategoria
             dtDescripcion.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT RTRIM(NUMSUBCATEGORIA) AS NUMSUBCATEGORIA, RTRIM(DESSUBCATEGORIA) AS DESSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODSUBCATEGORIA = " + Conversions.ToString(codigo);
+            sql = "SELECT RTRIM(NUMSUBCATEGORIA) AS NUMSUBCATEGORIA, RTRIM(DESSUBCATEGORIA) AS DESSUBCATEGORIA FROM SUBCATEGORIAPRODUCTO WHERE CODSUBCATEGORIA = " + codigo;
             try
             {
                 cmd.Connection = sqlc;

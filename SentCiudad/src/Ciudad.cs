@@ -66,7 +66,7 @@ public class Ciudad
             // receives the same value as CODCIUDAD.
             sql = "DECLARE @CODIGO AS NUMERIC(18) "
                 + "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD WITH (UPDLOCK, HOLDLOCK)) "
-                + "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @CODIGO, UPPER(@DESCRIPCION), @CODDEPARTAMENTO " + ", NULL" + ", " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE() )";
+                + "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @CODIGO, UPPER(@DESCRIPCION), @CODDEPARTAMENTO " + ", NULL" + ", " + codUsuario + ", " + codEmpresa + ", GETDATE() )";
             cmd.CommandText = sql;
             cmd.Parameters.Clear();
             // A null description is sent as an empty string. Upper-casing is done by the server
@@ -285,7 +285,7 @@ public class Ciudad
             sql = "";
             sql = "DECLARE @CODIGO AS NUMERIC(18) "
                 + "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD WITH (UPDLOCK, HOLDLOCK)) "
-                + "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @CODIGO, UPPER(@DESCRIPCION), NULL " + ", @CODZONA" + ", " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE() )";
+                + "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @CODIGO, UPPER(@DESCRIPCION), NULL " + ", @CODZONA" + ", " + codUsuario + ", " + codEmpresa + ", GETDATE() )";
             cmd.CommandText = sql;
             cmd.Parameters.Clear();
             cmd.Parameters.AddWithValue("@DESCRIPCION", descripcion ?? "");

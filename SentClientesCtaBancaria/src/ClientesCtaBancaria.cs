@@ -53,7 +53,7 @@ namespace SentClientesCtaBancaria
                 sql = "";
                 // Numeric codes are concatenated as text while the free-text fields go in as
                 // parameters; null text becomes an empty string rather than a database NULL.
-                sql = "INSERT INTO CLIENTESCTABANCARIA" + "(CODCLIENTE, CODBANCO, NUMCUENTA, TITULAR, CODUSUARIO, CODEMPRESA, FECGRA)" + " VALUES" + "(" + Conversions.ToString(codcliente) + ", " + Conversions.ToString(codbanco) + ", @numcuenta, @titular, " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE())";
+                sql = "INSERT INTO CLIENTESCTABANCARIA" + "(CODCLIENTE, CODBANCO, NUMCUENTA, TITULAR, CODUSUARIO, CODEMPRESA, FECGRA)" + " VALUES" + "(" + codcliente + ", " + codbanco + ", @numcuenta, @titular, " + codUsuario + ", " + codEmpresa + ", GETDATE())";
                 cmd.CommandText = sql;
                 // cmd is shared by every method of this instance, so stale parameters from an
                 // earlier call must be removed before adding these, or the names would be added
@@ -115,7 +115,7 @@ namespace SentClientesCtaBancaria
                 // CODBANCO and NUMCUENTA are both set from, and matched on, the same parameters,
                 // so this update can only change TITULAR, CODUSUARIO and FECGRA; a different bank
                 // or account number simply matches no row and the call still returns true.
-                sql = "UPDATE CLIENTESCTABANCARIA " + " SET " + "TITULAR = @titular, " + " CODBANCO = @codbanco, " + " NUMCUENTA = @numcuenta, " + " CODUSUARIO = " + Conversions.ToString(codUsuario) + ", " + " FECGRA = GETDATE() " + " WHERE CODCLIENTE = " + Conversions.ToString(codcliente) + " " + " AND CODBANCO = @codbanco" + " AND NUMCUENTA = @numcuenta" + " AND CODEMPRESA = " + Conversions.ToString(codEmpresa) + " ";
+                sql = "UPDATE CLIENTESCTABANCARIA " + " SET " + "TITULAR = @titular, " + " CODBANCO = @codbanco, " + " NUMCUENTA = @numcuenta, " + " CODUSUARIO = " + codUsuario + ", " + " FECGRA = GETDATE() " + " WHERE CODCLIENTE = " + codcliente + " " + " AND CODBANCO = @codbanco" + " AND NUMCUENTA = @numcuenta" + " AND CODEMPRESA = " + codEmpresa + " ";
                 cmd.CommandText = sql;
                 cmd.Parameters.Clear();
                 cmd.Parameters.AddWithValue("@titular", titular ?? "");
@@ -168,10 +168,10 @@ namespace SentClientesCtaBancaria
                 // opcion 1 deletes every account of the client within the company, ignoring
                 // codbanco and numcuenta; any other value deletes only the row matching both.
                 if (opcion == 1)
-                    sql = "DELETE FROM CLIENTESCTABANCARIA" + " WHERE CODCLIENTE = " + Conversions.ToString(codcliente) + " " + " AND CODEMPRESA = " + Conversions.ToString(codempresa) + " ";
+                    sql = "DELETE FROM CLIENTESCTABANCARIA" + " WHERE CODCLIENTE = " + codcliente + " " + " AND CODEMPRESA = " + codempresa + " ";
                 else
                 {
-                    sql = "DELETE FROM CLIENTESCTABANCARIA" + " WHERE CODCLIENTE = " + Conversions.ToString(codcliente) + " " + " AND CODBANCO =   @codbanco" + "  AND NUMCUENTA =  @numcuenta" + " AND CODEMPRESA = " + Conversions.ToString(codempresa) + " ";
+                    sql = "DELETE FROM CLIENTESCTABANCARIA" + " WHERE CODCLIENTE = " + codcliente + " " + " AND CODBANCO =   @codbanco" + "  AND NUMCUENTA =  @numcuenta" + " AND CODEMPRESA = " + codempresa + " ";
                     cmd.Parameters.AddWithValue("@codbanco", codbanco ?? "");
                     cmd.Parameters.AddWithValue("@numcuenta", numcuenta ?? "");
                 }
@@ -224,7 +224,7 @@ namespace SentClientesCtaBancaria
             sql = "";
             // Returns every client of the company given by codigo_empresa, with surname and first name
             // joined by a space as DESCRIPCION.
-            sql = "SELECT CODCLIENTE, RTRIM(NUMCLIENTE) AS NUMCLIENTE, RTRIM(APELLIDO) + ' ' + RTRIM(NOMBRE) AS DESCRIPCION " + " FROM CLIENTES " + " WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa) + "";
+            sql = "SELECT CODCLIENTE, RTRIM(NUMCLIENTE) AS NUMCLIENTE, RTRIM(APELLIDO) + ' ' + RTRIM(NOMBRE) AS DESCRIPCION " + " FROM CLIENTES " + " WHERE CODEMPRESA = " + codigo_empresa + "";
             try
             {
                 cmd.Connection = sqlc;
@@ -252,7 +252,7 @@ namespace SentClientesCtaBancaria
             sql = "";
             // The inner join to BANCO means an account row whose bank is missing is left out of
             // the result; a missing CUENTABANCARIA entry only leaves DESCRIPCION empty.
-            sql = " SELECT CC.CODCLIENTE, RTRIM(CL.APELLIDO) + ' ' + RTRIM(CL.NOMBRE) AS CLIENTE, " + " ISNULL(CC.NUMCUENTA,'') AS NUMCUENTA, " + " ISNULL(CB.DESCRIPCION,'') AS DESCRIPCION, " + " ISNULL(CC.CODBANCO,0) AS CODBANCO, " + " ISNULL(RTRIM(B.NUMBANCO),'') AS NUMBANCO, ISNULL(RTRIM(B.DESBANCO),'') AS DESBANCO, ISNULL(RTRIM(CC.TITULAR),'') AS TITULAR " + " FROM CLIENTESCTABANCARIA CC " + " INNER JOIN CLIENTES CL ON CC.CODCLIENTE = CL.CODCLIENTE " + " INNER JOIN BANCO B ON CC.CODBANCO = B.CODBANCO" + "  LEFT JOIN CUENTABANCARIA CB ON CC.NUMCUENTA = CB.NUMCUENTA AND CC.CODBANCO = CB.CODBANCO  " + " WHERE CC.CODEMPRESA = " + Conversions.ToString(codempresa) + " AND CC.CODCLIENTE = " + Conversions.ToString(codigo) + " ";
+            sql = " SELECT CC.CODCLIENTE, RTRIM(CL.APELLIDO) + ' ' + RTRIM(CL.NOMBRE) AS CLIENTE, " + " ISNULL(CC.NUMCUENTA,'') AS NUMCUENTA, " + " ISNULL(CB.DESCRIPCION,'') AS DESCRIPCION, " + " ISNULL(CC.CODBANCO,0) AS CODBANCO, " + " ISNULL(RTRIM(B.NUMBANCO),'') AS NUMBANCO, ISNULL(RTRIM(B.DESBANCO),'') AS DESBANCO, ISNULL(RTRIM(CC.TITULAR),'') AS TITULAR " + " FROM CLIENTESCTABANCARIA CC " + " INNER JOIN CLIENTES CL ON CC.CODCLIENTE = CL.CODCLIENTE " + " INNER JOIN BANCO B ON CC.CODBANCO = B.CODBANCO" + "  LEFT JOIN CUENTABANCARIA CB ON CC.NUMCUENTA = CB.NUMCUENTA AND CC.CODBANCO = CB.CODBANCO  " + " WHERE CC.CODEMPRESA = " + codempresa + " AND CC.CODCLIENTE = " + codigo + " ";
             try
             {
                 cmd.Connection = sqlc;

@@ -78,7 +78,7 @@ namespace SentContactoC
 			{
 				sql = "";
 				sql = "";
-				sql = "INSERT INTO NOMBRECONTACTO2(NUMCONTACTO, DESNOMBRECONTACTO2, CODUSUARIO, CODEMPRESA, CODCARGO, CODCLIENTE, FECGRA) " + " VALUES ('" + Conversions.ToString(num) + "', @desnombrecontacto2, " + Conversions.ToString(usugra) + "," + Conversions.ToString(codempresa) + "," + Conversions.ToString(codcargo) + "," + Conversions.ToString(codcliente) + ",'" + strFecha + "')";
+				sql = "INSERT INTO NOMBRECONTACTO2(NUMCONTACTO, DESNOMBRECONTACTO2, CODUSUARIO, CODEMPRESA, CODCARGO, CODCLIENTE, FECGRA) " + " VALUES ('" + num + "', @desnombrecontacto2, " + usugra + "," + codempresa + "," + codcargo + "," + codcliente + ",'" + strFecha + "')";
 				sqlCommand.CommandText = sql;
 				sqlCommand.Parameters.AddWithValue("@desnombrecontacto2", desnombrecontacto2 ?? "");
 				sqlCommand.ExecuteNonQuery();
@@ -155,7 +155,7 @@ namespace SentContactoC
 				sql = "";
 				// Without a transaction, the update is kept even if the audit write fails. The
 				// audit key uses numcontacto, not codnombrecontacto2.
-				sql = "UPDATE NOMBRECONTACTO2 SET DESNOMBRECONTACTO2=@desnombrecontacto2,  CODUSUARIO=" + Conversions.ToString(usugra) + ", CODEMPRESA=" + Conversions.ToString(codempresa) + ",  CODCARGO = " + Conversions.ToString(codcargo) + ", CODCLIENTE = " + Conversions.ToString(codcliente) + ",  FECGRA = '" + strFecha + "' WHERE CODNOMBRECONTACTO2=" + Conversions.ToString(codnombrecontacto2);
+				sql = "UPDATE NOMBRECONTACTO2 SET DESNOMBRECONTACTO2=@desnombrecontacto2,  CODUSUARIO=" + usugra + ", CODEMPRESA=" + codempresa + ",  CODCARGO = " + codcargo + ", CODCLIENTE = " + codcliente + ",  FECGRA = '" + strFecha + "' WHERE CODNOMBRECONTACTO2=" + codnombrecontacto2;
 				cmd = new SqlCommand(sql, cnn);
 				cmd.Parameters.AddWithValue("@desnombrecontacto2", desnombrecontacto2 ?? "");
 				cmd.ExecuteNonQuery();
@@ -183,7 +183,7 @@ namespace SentContactoC
 			cnn = ser.Abrir();
 			da = new SqlDataAdapter();
 			sql = "";
-			sql = "SELECT CODNOMBRECONTACTO2 FROM NOMBRECONTACTO2 WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa);
+			sql = "SELECT CODNOMBRECONTACTO2 FROM NOMBRECONTACTO2 WHERE CODEMPRESA = " + codigo_empresa;
 			da = new SqlDataAdapter(sql, cnn);
 			ds = new DataSet();
 			da.Fill(ds);
@@ -199,7 +199,7 @@ namespace SentContactoC
 			sql = "";
 			// Inner joins to CARGOCONTACTO and CLIENTES, so a contact with no matching job title
 			// or customer comes back as no rows.
-			sql = "SELECT N.CODNOMBRECONTACTO2, RTRIM(N.NUMCONTACTO) as NUMCONTACTO, RTRIM(N.DESNOMBRECONTACTO2) AS DESNOMBRECONTACTO2,  N.CODCARGO, rtrim(C.NUMCARGO) AS NUMCARGO, RTRIM(C.DESCARGO) AS DESCARGO, N.CODCLIENTE, RTRIM(CLI.NUMCLIENTE) AS NUMCLIENTE, RTRIM(RTRIM(CLI.APELLIDO)+','+RTRIM(CLI.NOMBRE)) AS NOMBRE, N.FECGRA " + " FROM NOMBRECONTACTO2 N, CARGOCONTACTO C, CLIENTES CLI " + " WHERE N.CODEMPRESA = " + Conversions.ToString(codigo_empresa) + " AND N.CODCARGO = C.CODCARGO AND N.CODCLIENTE = CLI.CODCLIENTE AND N.CODNOMBRECONTACTO2 = " + Conversions.ToString(codigo_de_busqueda);
+			sql = "SELECT N.CODNOMBRECONTACTO2, RTRIM(N.NUMCONTACTO) as NUMCONTACTO, RTRIM(N.DESNOMBRECONTACTO2) AS DESNOMBRECONTACTO2,  N.CODCARGO, rtrim(C.NUMCARGO) AS NUMCARGO, RTRIM(C.DESCARGO) AS DESCARGO, N.CODCLIENTE, RTRIM(CLI.NUMCLIENTE) AS NUMCLIENTE, RTRIM(RTRIM(CLI.APELLIDO)+','+RTRIM(CLI.NOMBRE)) AS NOMBRE, N.FECGRA " + " FROM NOMBRECONTACTO2 N, CARGOCONTACTO C, CLIENTES CLI " + " WHERE N.CODEMPRESA = " + codigo_empresa + " AND N.CODCARGO = C.CODCARGO AND N.CODCLIENTE = CLI.CODCLIENTE AND N.CODNOMBRECONTACTO2 = " + codigo_de_busqueda;
 			da = new SqlDataAdapter(sql, cnn);
 			ds = new DataSet();
 			da.Fill(ds);

@@ -82,7 +82,7 @@ namespace SentProveedor
                 sql = "";
                 // The new key is MAX+1 computed inside the same statement, so an empty table
                 // starts at 1. The locked read makes a concurrent insert wait for this one.
-                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODPROVEEDOR), 0) + 1 FROM PROVEEDOR WITH (UPDLOCK, HOLDLOCK)) INSERT INTO PROVEEDOR(CODPROVEEDOR, NUMPROVEEDOR, NOMBRE, APELLIDO, NUMCEDULA, RUC, DIRECCION, CODZONA, CODCIUDAD, TELEFONO, CELULAR, FAX, EMAIL, WEB, CODPLANCUENTA, OBSERVACION, CODPLANCUENTACHEQUE, CODCOMPROBANTE, PLAZOENTREGA, CANTIDADDIAS, CODCONDICION, BENEFICIARIO, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMPROVEEDOR), UPPER(@NOMBRE), UPPER(@APELLIDO), UPPER(@NUMCEDULA), UPPER(@RUC), UPPER(@DIRECCION), @CODZONA, @CODCIUDAD,  UPPER(@TELEFONO), UPPER(@CELULAR), UPPER(@FAX), UPPER(@EMAIL), UPPER(@WEB), @CODPLANCUENTA, UPPER(@OBSERVACION), @CODPLANCUENTACHEQUE, @CODCOMPROBANTE, @PLAZOENTREGA, @CANTIDADDIAS, @CODCONDICION,  @BENEFICIARIO, " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE()) ";
+                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODPROVEEDOR), 0) + 1 FROM PROVEEDOR WITH (UPDLOCK, HOLDLOCK)) INSERT INTO PROVEEDOR(CODPROVEEDOR, NUMPROVEEDOR, NOMBRE, APELLIDO, NUMCEDULA, RUC, DIRECCION, CODZONA, CODCIUDAD, TELEFONO, CELULAR, FAX, EMAIL, WEB, CODPLANCUENTA, OBSERVACION, CODPLANCUENTACHEQUE, CODCOMPROBANTE, PLAZOENTREGA, CANTIDADDIAS, CODCONDICION, BENEFICIARIO, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMPROVEEDOR), UPPER(@NOMBRE), UPPER(@APELLIDO), UPPER(@NUMCEDULA), UPPER(@RUC), UPPER(@DIRECCION), @CODZONA, @CODCIUDAD,  UPPER(@TELEFONO), UPPER(@CELULAR), UPPER(@FAX), UPPER(@EMAIL), UPPER(@WEB), @CODPLANCUENTA, UPPER(@OBSERVACION), @CODPLANCUENTACHEQUE, @CODCOMPROBANTE, @PLAZOENTREGA, @CANTIDADDIAS, @CODCONDICION,  @BENEFICIARIO, " + codUsuario + ", " + codEmpresa + ", GETDATE()) ";
                 cmd.CommandText = sql;
                 cmd.Parameters.AddWithValue("@NUMPROVEEDOR", numproveedor.TrimEnd());
                 // Quotes in names and address are replaced with spaces even though the values are
@@ -174,7 +174,7 @@ namespace SentProveedor
                 // Only the listed columns change; payment terms, document type, condition and
                 // supplier number keep their stored values. codigo selects the row, and a missing
                 // key updates nothing yet still commits and returns true.
-                sql = "UPDATE PROVEEDOR SET NOMBRE = UPPER(@NOMBRE), APELLIDO = UPPER(@APELLIDO), NUMCEDULA = UPPER(@NUMCEDULA), RUC = UPPER(@RUC), DIRECCION = UPPER(@DIRECCION), CODCIUDAD = @CODCIUDAD, CODZONA = @CODZONA , TELEFONO = UPPER(@TELEFONO), CELULAR = UPPER(@CELULAR), FAX = UPPER(@FAX), EMAIL = UPPER(@EMAIL), WEB = UPPER(@WEB), BENEFICIARIO = @BENEFICIARIO ,CODPLANCUENTA = @CODPLANCUENTA, OBSERVACION = UPPER(@OBSERVACION), CODUSUARIO = " + Conversions.ToString(codUsuario) + ", CODEMPRESA = " + Conversions.ToString(codEmpresa) + ", FECGRA = GETDATE() WHERE CODPROVEEDOR = " + Conversions.ToString(codigo);
+                sql = "UPDATE PROVEEDOR SET NOMBRE = UPPER(@NOMBRE), APELLIDO = UPPER(@APELLIDO), NUMCEDULA = UPPER(@NUMCEDULA), RUC = UPPER(@RUC), DIRECCION = UPPER(@DIRECCION), CODCIUDAD = @CODCIUDAD, CODZONA = @CODZONA , TELEFONO = UPPER(@TELEFONO), CELULAR = UPPER(@CELULAR), FAX = UPPER(@FAX), EMAIL = UPPER(@EMAIL), WEB = UPPER(@WEB), BENEFICIARIO = @BENEFICIARIO ,CODPLANCUENTA = @CODPLANCUENTA, OBSERVACION = UPPER(@OBSERVACION), CODUSUARIO = " + codUsuario + ", CODEMPRESA = " + codEmpresa + ", FECGRA = GETDATE() WHERE CODPROVEEDOR = " + codigo;
                 cmd.CommandText = sql;
                 cmd.Parameters.AddWithValue("@NOMBRE", nombre.TrimEnd().Replace("'", " "));
                 cmd.Parameters.AddWithValue("@APELLIDO", apellido.TrimEnd().Replace("'", " "));
@@ -233,7 +233,7 @@ namespace SentProveedor
             {
                 sql = "";
                 // A delete that matches no row still commits, writes the audit and returns true.
-                sql = "DELETE FROM PROVEEDOR WHERE CODPROVEEDOR = " + Conversions.ToString(codigo) + " ";
+                sql = "DELETE FROM PROVEEDOR WHERE CODPROVEEDOR = " + codigo + " ";
                 cmd.CommandText = sql;
                 cmd.ExecuteNonQuery();
                 // Flags 0,0,1 mark a deletion. Names go to the audit unchanged here, unlike insert
@@ -275,7 +275,7 @@ namespace SentProveedor
             da = new SqlDataAdapter();
             sql = "";
             // Lists every supplier key of one company.
-            sql = "SELECT CODPROVEEDOR FROM PROVEEDOR WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa);
+            sql = "SELECT CODPROVEEDOR FROM PROVEEDOR WHERE CODEMPRESA = " + codigo_empresa;
             try
             {
                 cmd.Connection = sqlc;
@@ -302,7 +302,7 @@ namespace SentProveedor
             sql = "";
             // Left joins keep suppliers with no zone or account; the ISNULL defaults turn those
             // missing parts into 0, an empty string or a space.
-            sql = "SELECT P.CODPROVEEDOR AS CODPROVEEDOR, RTRIM(P.NUMPROVEEDOR) AS NUMPROVEEDOR, RTRIM(P.NOMBRE) AS NOMBRE, RTRIM(P.APELLIDO) AS APELLIDO, RTRIM(P.NUMCEDULA) AS NUMCEDULA, RTRIM(P.RUC) AS RUC, ISNULL(RTRIM(P.DIRECCION), ' ') AS DIRECCION, RTRIM(P.TELEFONO) AS TELEFONO, RTRIM(P.CELULAR) AS CELULAR, RTRIM(P.FAX) AS FAX, ISNULL(RTRIM(P.EMAIL), ' ') AS EMAIL, ISNULL(RTRIM(P.WEB), ' ') AS WEB, ISNULL(Z.CODZONA, 0) AS CODZONA, ISNULL(RTRIM(Z.NUMZONA), '') AS NUMZONA, ISNULL(RTRIM(Z.DESZONA), '') AS DESZONA, ISNULL(PC.CODPLANCUENTA, 0) AS CUENTAPROVEEDOR, ISNULL(RTRIM(PC.NUMPLANCUENTA), ' ') AS NUMCUENTAPROVEEDOR, ISNULL(RTRIM(PC.DESPLANCUENTA), ' ') AS DESCUENTAPROVEEDOR, RTRIM(P.OBSERVACION) AS OBSERVACION FROM PROVEEDOR P LEFT OUTER JOIN ZONA Z ON P.CODZONA = Z.CODZONA LEFT OUTER JOIN PLANCUENTAS PC ON P.CODPLANCUENTA = PC.CODPLANCUENTA WHERE P.CODPROVEEDOR = " + Conversions.ToString(codigo) + " ";
+            sql = "SELECT P.CODPROVEEDOR AS CODPROVEEDOR, RTRIM(P.NUMPROVEEDOR) AS NUMPROVEEDOR, RTRIM(P.NOMBRE) AS NOMBRE, RTRIM(P.APELLIDO) AS APELLIDO, RTRIM(P.NUMCEDULA) AS NUMCEDULA, RTRIM(P.RUC) AS RUC, ISNULL(RTRIM(P.DIRECCION), ' ') AS DIRECCION, RTRIM(P.TELEFONO) AS TELEFONO, RTRIM(P.CELULAR) AS CELULAR, RTRIM(P.FAX) AS FAX, ISNULL(RTRIM(P.EMAIL), ' ') AS EMAIL, ISNULL(RTRIM(P.WEB), ' ') AS WEB, ISNULL(Z.CODZONA, 0) AS CODZONA, ISNULL(RTRIM(Z.NUMZONA), '') AS NUMZONA, ISNULL(RTRIM(Z.DESZONA), '') AS DESZONA, ISNULL(PC.CODPLANCUENTA, 0) AS CUENTAPROVEEDOR, ISNULL(RTRIM(PC.NUMPLANCUENTA), ' ') AS NUMCUENTAPROVEEDOR, ISNULL(RTRIM(PC.DESPLANCUENTA), ' ') AS DESCUENTAPROVEEDOR, RTRIM(P.OBSERVACION) AS OBSERVACION FROM PROVEEDOR P LEFT OUTER JOIN ZONA Z ON P.CODZONA = Z.CODZONA LEFT OUTER JOIN PLANCUENTAS PC ON P.CODPLANCUENTA = PC.CODPLANCUENTA WHERE P.CODPROVEEDOR = " + codigo + " ";
             try
             {
                 cmd.Connection = sqlc;
@@ -329,7 +329,7 @@ namespace SentProveedor
             sql = "";
             // Inner joins drop any zone whose city, department or country row is missing. The text
             // reads zone / country / department / city.
-            sql = "SELECT (RTRIM(Z.DESZONA)+' / '+RTRIM(P.DESPAIS)+' / '+RTRIM(D.DESDEPARTAMENTO)+' / '+RTRIM(C.DESCIUDAD)) AS DESCRIPCION, Z.CODZONA AS CODIGO FROM ZONA Z INNER JOIN CIUDAD C ON Z.CODCIUDAD = C.CODCIUDAD INNER JOIN DEPARTAMENTO D ON C.CODDEPARTAMENTO = D.CODDEPARTAMENTO  INNER JOIN PAIS P ON D.CODPAIS = P.CODPAIS WHERE Z.CODEMPRESA = " + Conversions.ToString(codEmpresa) + " ORDER BY Z.DESZONA";
+            sql = "SELECT (RTRIM(Z.DESZONA)+' / '+RTRIM(P.DESPAIS)+' / '+RTRIM(D.DESDEPARTAMENTO)+' / '+RTRIM(C.DESCIUDAD)) AS DESCRIPCION, Z.CODZONA AS CODIGO FROM ZONA Z INNER JOIN CIUDAD C ON Z.CODCIUDAD = C.CODCIUDAD INNER JOIN DEPARTAMENTO D ON C.CODDEPARTAMENTO = D.CODDEPARTAMENTO  INNER JOIN PAIS P ON D.CODPAIS = P.CODPAIS WHERE Z.CODEMPRESA = " + codEmpresa + " ORDER BY Z.DESZONA";
             try
             {
                 cmd.Connection = sqlc;
@@ -356,7 +356,7 @@ namespace SentProveedor
             // Only values ISNUMERIC accepts are counted, so codes with letters are ignored.
             // ISNUMERIC also accepts forms such as "1e3" that the cast can reject, which fails the
             // whole query. No numeric codes gives "0".
-            sql = "SELECT ISNULL(MAX(CAST(NUMPROVEEDOR AS NUMERIC(10))), 0) AS ULTIMO FROM PROVEEDOR WHERE ISNUMERIC(NUMPROVEEDOR) = 1 AND CODEMPRESA = " + Conversions.ToString(codEmpresa);
+            sql = "SELECT ISNULL(MAX(CAST(NUMPROVEEDOR AS NUMERIC(10))), 0) AS ULTIMO FROM PROVEEDOR WHERE ISNUMERIC(NUMPROVEEDOR) = 1 AND CODEMPRESA = " + codEmpresa;
             long ultimo = 0L;
             try
             {

@@ -78,7 +78,7 @@ namespace SentVendedor
                 "PORCENCOMI, ESTADOVENDEDOR, TIENEDESCUENTO) " +
                 "VALUES" +
                 "(@CODIGO, @NUMVENDEDOR, @DESVENDEDOR, @DIRECCION, @TELEFONO, @CELULAR, " +
-                " @USUARIO, " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE()," +
+                " @USUARIO, " + codUsuario + ", " + codEmpresa + ", GETDATE()," +
                 " @PORCENCOMI, @ESTADOVENDEDOR, @TIENEDESCUENTO )";
 
                 cmd.Parameters.Clear();
@@ -150,11 +150,11 @@ namespace SentVendedor
                 // Unlike Insertar, this writes CEDULA and upper-cases the name in SQL rather than
                 // in C#. The key and user code are concatenated as numbers because they are longs.
                 sql = "UPDATE VENDEDOR SET DESVENDEDOR = UPPER(@DESVENDEDOR), " +
-                    "CODUSUARIO = " + Conversions.ToString(codUsuario) + ", DIRECCION = @DIRECCION, TELEFONO = @TELEFONO, " +
+                    "CODUSUARIO = " + codUsuario + ", DIRECCION = @DIRECCION, TELEFONO = @TELEFONO, " +
                     "CELULAR = @CELULAR, CEDULA = @CEDULA, " +
                     "PORCENCOMI = @PORCENCOMI, ESTADOVENDEDOR  = @ESTADOVENDEDOR ,  TIENEDESCUENTO = @TIENEDESCUENTO , " +
                     "USUARIO = @USUARIO, FECGRA = GETDATE() " +
-                    "WHERE CODVENDEDOR = " + Conversions.ToString(codigo) + "";
+                    "WHERE CODVENDEDOR = " + codigo + "";
 
                 cmd.Parameters.Clear();
                 cmd.Parameters.AddWithValue("@DESVENDEDOR", descripcion ?? "");
@@ -212,7 +212,7 @@ namespace SentVendedor
                 sql = "";
                 // Removes exactly the row with this key; if none matches, the delete affects zero
                 // rows and the audit entry is still written and committed.
-                sql = "DELETE FROM VENDEDOR WHERE CODVENDEDOR = " + Conversions.ToString(codigo) + " ";
+                sql = "DELETE FROM VENDEDOR WHERE CODVENDEDOR = " + codigo + " ";
                 cmd.CommandText = sql;
                 cmd.ExecuteNonQuery();
                 // Flags 0, 0, 1 mark a deletion in the audit log.
@@ -253,7 +253,7 @@ namespace SentVendedor
             ser.Abrir(ref sqlc);
             sql = "";
             sql = "SELECT CODVENDEDOR " +
-                "FROM VENDEDOR WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa) + "";
+                "FROM VENDEDOR WHERE CODEMPRESA = " + codigo_empresa + "";
             try
             {
                 cmd.Connection = sqlc;
@@ -316,7 +316,7 @@ namespace SentVendedor
                 " LEFT OUTER JOIN SUCURSAL SU ON  V.CODSUCURSALPRODUCTO = SU.CODSUCURSAL  " +
                 " LEFT OUTER JOIN  USUARIO U ON  V.USUARIO = U.CODUSUARIO  " +
                 " LEFT OUTER JOIN SUPERVISORVENTA SV ON SV.CODSUPERVISOR = V.CODSUPERVISOR  " +
-                " WHERE CODVENDEDOR = " + Conversions.ToString(codigo) + " ";
+                " WHERE CODVENDEDOR = " + codigo + " ";
 
             try
             {

@@ -62,7 +62,7 @@ namespace sentFamilia
 				sql = "";
 				// The new CODFAMILIA is MAX+1 over the whole table, not per company; an empty
 				// table yields 1, and a table whose top code is 41 yields 42.
-				sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFAMILIA), 0) + 1 FROM FAMILIA WITH (UPDLOCK, HOLDLOCK)) INSERT INTO FAMILIA(CODFAMILIA, NUMFAMILIA, DESFAMILIA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMFAMILIA), UPPER(@DESFAMILIA), " + Conversions.ToString(codUsuario) + ", " + Conversions.ToString(codEmpresa) + ", GETDATE())";
+				sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODFAMILIA), 0) + 1 FROM FAMILIA WITH (UPDLOCK, HOLDLOCK)) INSERT INTO FAMILIA(CODFAMILIA, NUMFAMILIA, DESFAMILIA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, UPPER(@NUMFAMILIA), UPPER(@DESFAMILIA), " + codUsuario + ", " + codEmpresa + ", GETDATE())";
 				cmd.CommandText = sql;
 				// Parameters are cleared before and after each use because cmd is a shared field
 				// reused by every method, including the audit call.
@@ -115,7 +115,7 @@ namespace sentFamilia
 				sql = "";
 				// Only the description, user and timestamp change; NUMFAMILIA is kept, and
 				// numcodigo is used only for the audit record.
-				sql = "UPDATE FAMILIA SET DESFAMILIA = UPPER(@DESFAMILIA), CODUSUARIO = " + Conversions.ToString(codUsuario) + ", FECGRA = GETDATE() WHERE CODFAMILIA = " + Conversions.ToString(codigo);
+				sql = "UPDATE FAMILIA SET DESFAMILIA = UPPER(@DESFAMILIA), CODUSUARIO = " + codUsuario + ", FECGRA = GETDATE() WHERE CODFAMILIA = " + codigo;
 				cmd.CommandText = sql;
 				cmd.Parameters.Clear();
 				cmd.Parameters.AddWithValue("@DESFAMILIA", descripcion ?? "");
@@ -166,7 +166,7 @@ namespace sentFamilia
 			try
 			{
 				sql = "";
-				sql = "DELETE FROM FAMILIA WHERE CODFAMILIA = " + Conversions.ToString(codigo) + " ";
+				sql = "DELETE FROM FAMILIA WHERE CODFAMILIA = " + codigo + " ";
 				cmd.CommandText = sql;
 				cmd.ExecuteNonQuery();
 				Auditoria obj = auditoria;
@@ -208,7 +208,7 @@ namespace sentFamilia
 			ser.Abrir(ref sqlc);
 			sql = "";
 			// Returns every family code of the company.
-			sql = "SELECT CODFAMILIA FROM FAMILIA WHERE CODEMPRESA = " + Conversions.ToString(codigo_empresa);
+			sql = "SELECT CODFAMILIA FROM FAMILIA WHERE CODEMPRESA = " + codigo_empresa;
 			try
 			{
 				cmd.Connection = sqlc;
@@ -233,7 +233,7 @@ namespace sentFamilia
 			sql = "";
 			// RTRIM strips the trailing padding stored in the columns before the values are
 			// returned.
-			sql = "SELECT RTRIM(NUMFAMILIA) AS NUMFAMILIA, RTRIM(DESFAMILIA) AS DESFAMILIA FROM FAMILIA WHERE CODFAMILIA = " + Conversions.ToString(codigo);
+			sql = "SELECT RTRIM(NUMFAMILIA) AS NUMFAMILIA, RTRIM(DESFAMILIA) AS DESFAMILIA FROM FAMILIA WHERE CODFAMILIA = " + codigo;
 			try
 			{
 				cmd.Connection = sqlc;

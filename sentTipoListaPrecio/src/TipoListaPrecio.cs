@@ -51,7 +51,7 @@ namespace sentTipoListaPrecio
                 sql = "";
                 // The next code is computed as MAX(CODLISTA)+1 inside the same statement, so an
                 // empty table yields 1; with existing codes 1..7 the new row gets 8.
-                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODLISTA), 0) + 1 FROM TIPOLISTA WITH (UPDLOCK, HOLDLOCK)) INSERT INTO TIPOLISTA(CODLISTA, NUMLISTA, DESLISTA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @NUMLISTA, @DESLISTA, " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codUsuario) + ", " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codEmpresa) + ", GETDATE())";
+                sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODLISTA), 0) + 1 FROM TIPOLISTA WITH (UPDLOCK, HOLDLOCK)) INSERT INTO TIPOLISTA(CODLISTA, NUMLISTA, DESLISTA, CODUSUARIO, CODEMPRESA, FECGRA) VALUES(@CODIGO, @NUMLISTA, @DESLISTA, " + codUsuario + ", " + codEmpresa + ", GETDATE())";
                 cmd.CommandText = sql;
                 // Parameters are cleared before and after the statement because one command object
                 // is shared by every method and by the audit call.
@@ -103,7 +103,7 @@ namespace sentTipoListaPrecio
                 sql = "";
                 // Only the description, user and timestamp are updated; NUMLISTA keeps its value,
                 // and numcodigo is used only for the audit entry.
-                sql = "UPDATE TIPOLISTA SET DESLISTA = @DESLISTA, CODUSUARIO = " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codUsuario) + ", FECGRA = GETDATE() WHERE CODLISTA = " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codigo) + "";
+                sql = "UPDATE TIPOLISTA SET DESLISTA = @DESLISTA, CODUSUARIO = " + codUsuario + ", FECGRA = GETDATE() WHERE CODLISTA = " + codigo + "";
                 cmd.CommandText = sql;
                 cmd.Parameters.Clear();
                 cmd.Parameters.AddWithValue("@DESLISTA", descripcion.ToUpper());
@@ -149,7 +149,7 @@ namespace sentTipoListaPrecio
                 sql = "";
                 // Deleting a code that does not exist affects no rows and still commits and writes
                 // the audit entry.
-                sql = "DELETE FROM TIPOLISTA WHERE CODLISTA = " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codigo) + " ";
+                sql = "DELETE FROM TIPOLISTA WHERE CODLISTA = " + codigo + " ";
                 cmd.CommandText = sql;
                 cmd.ExecuteNonQuery();
                 // Flags 0,0,1 record this audit entry as a deletion.
@@ -187,7 +187,7 @@ namespace sentTipoListaPrecio
             dtCodigo.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT CODLISTA FROM TIPOLISTA WHERE CODEMPRESA = " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codigo_empresa) + "";
+            sql = "SELECT CODLISTA FROM TIPOLISTA WHERE CODEMPRESA = " + codigo_empresa + "";
             try
             {
                 cmd.Connection = sqlc;
@@ -214,7 +214,7 @@ namespace sentTipoListaPrecio
             dtDescripcion.Rows.Clear();
             ser.Abrir(ref sqlc);
             sql = "";
-            sql = "SELECT RTRIM(NUMLISTA) AS NUMLISTA, RTRIM(DESLISTA) AS DESLISTA FROM TIPOLISTA WHERE CODLISTA = " + Microsoft.VisualBasic.CompilerServices.Conversions.ToString(codigo) + "";
+            sql = "SELECT RTRIM(NUMLISTA) AS NUMLISTA, RTRIM(DESLISTA) AS DESLISTA FROM TIPOLISTA WHERE CODLISTA = " + codigo + "";
             try
             {
                 cmd.Connection = sqlc;
