@@ -42,11 +42,12 @@ Partial Public Class Informes
             With ds
                 ds.ReadXml(direccion)
                 ser.Abrir(sqlc)
-                cmd.Connection = sqlc
-                cmd.CommandText = sql
-                dr = cmd.ExecuteReader
 
                 Try
+                    cmd.Connection = sqlc
+                    cmd.CommandText = sql
+                    dr = cmd.ExecuteReader
+
                     With dr
                         Do While .Read
 
