@@ -147,11 +147,13 @@ Partial Public Class Informes
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 ser.Cerrar(sqlc)
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
 
         End Try
@@ -201,7 +203,7 @@ Partial Public Class Informes
                 " INNER JOIN PRODUCTOS P ON DD.CODPRODUCTO = P.CODPRODUCTO " & _
                 " LEFT OUTER JOIN VENTAS V ON D.CODVENTA = V.CODVENTA " & _
                 " WHERE D.CODEMPRESA =  " & empCodigo & " " & condiciones & "" & _
-                "  ORDER BY NUMSUCURSAL, FECHADEVOLUCION, NUMTIPOCOMPRO, NUMERO, LINEANUMERO "
+                "  ORDER BY NUMSUCURSAL, D.FECHADEVOLUCION, NUMTIPOCOMPRO, NUMERO, LINEANUMERO "
 
 
         Try
@@ -272,11 +274,13 @@ Partial Public Class Informes
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 ser.Cerrar(sqlc)
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
 
         End Try
