@@ -15,7 +15,7 @@ Partial Public Class Informes
               "  RTRIM(T.DESCOMPROBANTE) AS TIPOCOMPROBANTE, RTRIM (I.NUMINVENTARIO) AS NROINVENTARIO, " &
               "  RTRIM(M.DESMONEDA) AS MONEDA, I.TIPOINVENTARIO AS TIPOINVENTARIO, P.CODPRODUCTO, I.COTIZACION1 AS COTIZACION, " &
               " RTRIM(P.CODIGOBARRA) AS CODIGO, RTRIM(P.DESPRODUCTO) AS DESCRIPCION, IND.CANTIDAD AS CANTIDAD,  " &
-              " P.CODMONEDA AS CODMONEDA, " &
+              " I.CODMONEDA AS CODMONEDA, " &
               " IND.COSTOULTIMO * I.COTIZACION1 AS ULTIMOCOSTOINFORME, IND.COSTOULTIMO AS ULTIMOCOSTO,  " &
               " IND.CANTIDAD * IND.COSTOULTIMO AS TOTAL, " &
               " IND.CANTIDAD * IND.COSTOULTIMO * I.COTIZACION1 AS TOTALINFORME,  " &
@@ -27,7 +27,7 @@ Partial Public Class Informes
               " INNER JOIN MONEDA M ON I.CODMONEDA = M.CODMONEDA " &
               " INNER JOIN TIPOCOMPROBANTE T ON I.CODCOMPROBANTE = T.CODCOMPROBANTE " &
               " WHERE I.CODEMPRESA = " & empCodigo & " " & condiciones &
-              "  ORDER BY S.NUMSUCURSAL, I.TIPOINVENTARIO, T.NUMTIPOCOMPRO, FECHAINVENTARIO, I.NUMINVENTARIO, LINEANUMERO "
+              "  ORDER BY S.NUMSUCURSAL, I.TIPOINVENTARIO, T.NUMTIPOCOMPRO, I.FECHAINVENTARIO, I.NUMINVENTARIO, LINEANUMERO "
 
         Try
             ds.ReadXml(direccion)
@@ -35,8 +35,8 @@ Partial Public Class Informes
             cmd.Connection = sqlc
             cmd.CommandText = sql
 
-            dr = cmd.ExecuteReader
             Try
+                dr = cmd.ExecuteReader
                 While dr.Read
                     row = ds.Tables("Detalle").NewRow
                     row.Item("Campo1") = dr("NUMSUCURSAL")
@@ -60,10 +60,10 @@ Partial Public Class Informes
 
                     If codMoneda = dr("CODMONEDA") Then
                         row.Item("Numero10") = Math.Round(dr("TOTAL"), candecimales)
-                        row.Item("Numero6") = dr("ULTIMOCOSTOINFORME")
+                        row.Item("Numero6") = dr("ULTIMOCOSTO")
                     Else
                         row.Item("Numero10") = Math.Round(dr("TOTALINFORME") / cotizacion, candecimales)
-                        row.Item("Numero6") = Math.Round(dr("ULTIMOCOSTO") / cotizacion, candecimales)
+                        row.Item("Numero6") = Math.Round(dr("ULTIMOCOSTOINFORME") / cotizacion, candecimales)
                     End If
 
                     ds.Tables("Detalle").Rows.Add(row)
@@ -142,8 +142,8 @@ Partial Public Class Informes
             cmd.Connection = sqlc
             cmd.CommandText = sql
 
-            dr = cmd.ExecuteReader
             Try
+                dr = cmd.ExecuteReader
 
                 While dr.Read
 
