@@ -38,8 +38,8 @@ Partial Public Class Informes
             ser.Abrir(sqlc)
             cmd.Connection = sqlc
             cmd.CommandText = sql
-            dr = cmd.ExecuteReader
             Try
+                dr = cmd.ExecuteReader
                 Do While dr.Read()
 
                     row = ds.Tables("Detalle").NewRow
@@ -146,10 +146,10 @@ Partial Public Class Informes
             cmd.Connection = sqlc
             cmd.CommandText = sql
 
-            dr = cmd.ExecuteReader
-
-
             Try
+                dr = cmd.ExecuteReader
+
+
                 Do While dr.Read()
 
                     row = ds.Tables("Detalle").NewRow
