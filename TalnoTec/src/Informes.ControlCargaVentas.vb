@@ -53,10 +53,10 @@ Partial Public Class Informes
         Try
             ds.ReadXml(direccion)
             ser.Abrir(sqlc)
-            cmd.Connection = sqlc
-            cmd.CommandText = sql
-            dr = cmd.ExecuteReader
             Try
+                cmd.Connection = sqlc
+                cmd.CommandText = sql
+                dr = cmd.ExecuteReader
                 While dr.Read
                     row = ds.Tables("Detalle").NewRow
                     row.Item("Campo1") = dr.Item("NUMSUCURSAL")
