@@ -183,12 +183,12 @@ Partial Public Class Informes
             ds.ReadXml(direccion)
 
             ser.Abrir(sqlc)
+            Try
             cmd.Connection = sqlc
             cmd.CommandText = sql
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@HASTAFECHA", HastaFecha)
             dr = cmd.ExecuteReader
-            Try
                 While dr.Read = True
                     row = ds.Tables("Detalle").NewRow
                     row.Item("Campo1") = dr("NUMFAMILIA")
@@ -220,9 +220,9 @@ Partial Public Class Informes
                     row.Item("Numero12") = Math.Round(dr("UTILIDAD") / CotizacionMonedaInf, canDecimales)
                     row.Item("Numero13") = dr("PORCENUTILI")
 
-                    acumulaCantDevo = dr("TOTALCANTDEVO")
-                    acumulaPrecioDevo = dr("TOTALPRECIODEVO")
-                    acumulaCostoDevo = dr("TOTALCOSTODEVO")
+                    acumulaCantDevo += dr("TOTALCANTDEVO")
+                    acumulaPrecioDevo += dr("TOTALPRECIODEVO")
+                    acumulaCostoDevo += dr("TOTALCOSTODEVO")
 
 
                     ds.Tables("Detalle").Rows.Add(row)
