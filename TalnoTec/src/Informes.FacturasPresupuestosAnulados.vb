@@ -71,7 +71,7 @@ Partial Public Class Informes
                         row.Item("Numero3") = dr("TOTALIVAINFORME") / CotizacionMonedaInf
                         row.Item("Numero4") = dr("TOTALFACTURAINFORME") / CotizacionMonedaInf
 
-                        row.Item("Numero9") = dr("IMPORTEDESCUENTO") / CotizacionMonedaInf
+                        row.Item("Numero9") = dr("IMPORTEDESCUENTOINFORME") / CotizacionMonedaInf
                     End If
 
                     row.Item("Numero7") = dr("PORCENTAJEDESCUENTO")
@@ -105,7 +105,7 @@ Partial Public Class Informes
         Catch ex As Exception ' Para capturar error externo
             MsgBox("Error" & vbCrLf & ex.Message)
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
 
         Return ds
@@ -169,7 +169,7 @@ Partial Public Class Informes
                         row.Item("Numero3") = dr("TOTALIVAINFORME") / CotizacionMonedaInf
                         row.Item("Numero4") = dr("TOTALFACTURAINFORME") / CotizacionMonedaInf
 
-                        row.Item("Numero9") = dr("IMPORTEDESCUENTO") / CotizacionMonedaInf
+                        row.Item("Numero9") = dr("IMPORTEDESCUENTOINFORME") / CotizacionMonedaInf
                     End If
 
                     row.Item("Numero7") = dr("PORCENTAJEDESCUENTO")
@@ -203,7 +203,7 @@ Partial Public Class Informes
         Catch ex As Exception ' Para capturar error externo
             MsgBox("Error" & vbCrLf & ex.Message)
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
 
         Return ds
