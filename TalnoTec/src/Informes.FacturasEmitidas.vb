@@ -124,7 +124,7 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox("Error" & vbCrLf & ex.Message)
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
         Return (ds)
     End Function
@@ -229,7 +229,7 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox("Error" & vbCrLf & ex.Message)
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
         Return (ds)
     End Function
