@@ -109,6 +109,7 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
+            ser.Cerrar(sqlc)
         End Try
 
         Return ds
