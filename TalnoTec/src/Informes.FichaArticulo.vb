@@ -50,7 +50,7 @@ Partial Public Class Informes
                                     " RTRIM(L.NUMLINEA) AS NUMLINEA, RTRIM(L.DESLINEA) AS LINEA, " & _
                                     " RTRIM(R.NUMRUBRO) AS NUMRUBRO, RTRIM(R.DESRUBRO) AS RUBRO, " & _
                                     " RTRIM(P.CODPRODUCTO) AS CODPRODUCTO, RTRIM(P.CODIGOBARRA) AS CODIGO, RTRIM(P.DESPRODUCTO) AS DESCRIPCION, " & _
-                                    " ISNULL((SELECT CONVERT(VARCHAR(10), ULTIMOINVENTARIO,103) " & _
+                                    " ISNULL((SELECT CONVERT(VARCHAR(10), ULTIMOINVENTARIO,112) " & _
                                     " FROM PRODUCTOSUCURSAL " & _
                                     " WHERE CODPRODUCTO = P.CODPRODUCTO AND CODSUCURSAL = S.CODSUCURSAL),'') AS FECHAINVENTARIO, " & _
                                     " ISNULL((SELECT STOCKINICIAL " & _
@@ -216,6 +216,7 @@ Partial Public Class Informes
                     cmd1.Parameters.AddWithValue("@FECHADESDE", fecha_desde)
                     cmd1.Parameters.AddWithValue("@FECHAHASTA", fecha_hasta)
                     dr1 = cmd1.ExecuteReader
+                    SaldoAnterior = 0
                     Try
                         Do While dr1.Read()
                             SaldoAnterior = dr1("SALDOANTERIOR")
@@ -478,7 +479,11 @@ Partial Public Class Informes
                             row("Campo16") = dr("NUMRUBRO")
                             row("Campo5") = dr("CODIGO")
                             row("Campo6") = dr("DESCRIPCION")
-                            row("Campo7") = dr("FECHAINVENTARIO")
+                            If Len(dr("FECHAINVENTARIO")) = 0 Then
+                                row("Campo7") = dr("FECHAINVENTARIO")
+                            Else
+                                row("Campo7") = Mid(dr("FECHAINVENTARIO"), 7, 2) & "/" & Mid(dr("FECHAINVENTARIO"), 5, 2) & "/" & Mid(dr("FECHAINVENTARIO"), 1, 4)
+                            End If
                             row("Numero1") = dr("STOCKINICIAL")
                             row("Numero2") = dr("CANTIDAD")
                             row("Campo8") = dr1("FECHAMOVIMIENTO")
@@ -503,7 +508,7 @@ Partial Public Class Informes
                             ds.Tables("Detalle").Rows.Add(row)
                         Loop
                     Catch ex As Exception
-                        MsgBox(ex.ToString)
+                        Throw
                     End Try
 
                     SaldoActual = 0
@@ -549,6 +554,7 @@ Partial Public Class Informes
 
             Catch ex As Exception
                 MsgBox(ex.Message)
+                ds.Clear()
             Finally
                 dr.Close()
                 ser.Cerrar(sqlc)
@@ -561,7 +567,8 @@ Partial Public Class Informes
         Catch ex As SqlException
             MsgBox(ex.Message)
         Finally
-
+            ser.Cerrar(sqlc)
+            ser.Cerrar(sqlc1)
         End Try
 
         Return ds
