@@ -51,7 +51,7 @@ Partial Public Class Informes
             " INNER JOIN PROVEEDOR PRO ON C.CODPROVEEDOR = PRO.CODPROVEEDOR " & _
             " INNER JOIN PRODUCTOS P ON CD.CODPRODUCTO = P.CODPRODUCTO " & _
             " WHERE P.CODEMPRESA = " & empCodigo & " " & condiciones & _
-            " ORDER BY NUMSUCURSALORDEN, NUMTIPOCOMPROORDEN, NROCOMPROBANTE, P.CODIGOBARRA "
+            " ORDER BY NUMSUCURSALORDEN, NUMTIPOCOMPROORDEN, NROCOMPROBANTEORDEN, P.CODIGOBARRA "
         Try
             ds.ReadXml(direccion)
             ser.Abrir(sqlc)
@@ -128,6 +128,7 @@ Partial Public Class Informes
             MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
+            ser.Cerrar(scon)
         End Try
         Return ds
     End Function
