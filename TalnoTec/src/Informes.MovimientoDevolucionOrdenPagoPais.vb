@@ -231,11 +231,13 @@ Partial Public Class Informes
                 row = ds.Tables("Cabecera").NewRow
                 row("Campo1") = empDescripcion
                 ds.Tables("Cabecera").Rows.Add(row)
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.ToString)
             Finally
                 ser.Cerrar(sqlc)
             End Try
         Finally
+            ser.Cerrar(sqlc)
         End Try
         Return (ds)
     End Function
