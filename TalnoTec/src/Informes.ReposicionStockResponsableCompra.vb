@@ -63,6 +63,7 @@ Partial Public Class Informes
               " FROM COTIZACION COTI INNER JOIN " & _
               " MONEDA MON ON COTI.CODMONEDA = MON.CODMONEDA " & _
               " WHERE MON.CODMONEDA = MO.CODMONEDA " & _
+              " AND COTI.CODEMPRESA = @CODEMPRESA " & _
               " AND COTI.FECHAMOVIMIENTO <= @HASTAFECHA) " & _
               " AND MO.CODMONEDA = P.CODMONEDA " & _
               " AND CT.CODEMPRESA = " & empCodigo & "), 0) AS COTIZACION, " & _
@@ -91,6 +92,7 @@ Partial Public Class Informes
             cmd.CommandText = sql
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@HASTAFECHATEXTO", If(HastaFecha, ""))
+            cmd.Parameters.AddWithValue("@CODEMPRESA", empCodigo)
             dr = cmd.ExecuteReader
 
             While dr.Read
