@@ -100,6 +100,8 @@ Partial Public Class Informes
             row("Campo35") = moneda_descripcion
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
+            MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -170,8 +172,8 @@ Partial Public Class Informes
                 row("Numero3") = dr("TOTALIVA")
                 row("Numero4") = dr("COTIZACION")
                 row("Numero5") = dr("CANTIDAD")
-                row("Numero6") = dr("COSTO")
-                row("Numero7") = Math.Round((dr("COSTO") * dr("CANTIDAD")), candecimales)
+                row("Numero6") = dr("COSTOUNITARIO")
+                row("Numero7") = Math.Round((dr("COSTOUNITARIO") * dr("CANTIDAD")), candecimales)
                 row("Numero8") = dr("TOTALDESCUENTO")
                 row("Numero9") = dr("TOTALCOMPRA")
                 If dr("CODMONEDA") = moneda_informe Then
@@ -200,6 +202,8 @@ Partial Public Class Informes
 
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As SqlException
+            MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
