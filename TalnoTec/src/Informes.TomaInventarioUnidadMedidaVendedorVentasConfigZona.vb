@@ -174,6 +174,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -271,6 +272,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
