@@ -169,10 +169,10 @@ Partial Public Class Informes
             'pasar la consulta al comando
             cmd.CommandText = sql
 
-            'crear el lector
-            dr = cmd.ExecuteReader()
-
             Try
+                'crear el lector
+                dr = cmd.ExecuteReader()
+
                 While dr.Read()
                     'tabla detalle
                     row = ds.Tables("Detalle").NewRow
@@ -254,12 +254,14 @@ Partial Public Class Informes
 
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 'cerrar conexion
                 ser.Cerrar(sqlc)
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
         End Try
         Return ds
@@ -332,9 +334,9 @@ Partial Public Class Informes
             cmd.CommandText = sql
 
             'crear el lector
-            dr = cmd.ExecuteReader()
-
             Try
+                dr = cmd.ExecuteReader()
+
                 Dim fechaanterior As String
                 While dr.Read()
                     'tabla detalle
@@ -375,12 +377,14 @@ Partial Public Class Informes
 
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 'cerrar conexion
                 ser.Cerrar(sqlc)
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
         End Try
         Return ds
