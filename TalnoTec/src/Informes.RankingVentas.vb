@@ -85,7 +85,7 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
 
         Return ds
@@ -251,7 +251,7 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
 
         Return ds
