@@ -292,7 +292,7 @@ Partial Public Class Informes
                 Dim cantidadSum As Integer
 
                 ' Filler keeps the body length fixed. Detail mode gives N items plus 13-N fillers,
-                ' or N items plus 2 discount rows plus 10-N fillers. Summary mode gives 13 either
+                ' or N items plus 2 discount rows plus 11-N fillers. Summary mode gives 13 either
                 ' way. If N exceeds the count, the loop runs zero times and no note line is
                 ' printed.
                 If detalle = True Then
@@ -300,7 +300,7 @@ Partial Public Class Informes
                     If subtotalDesc = 0 Then
                         cantidadSum = 13 - dtCabecera.Rows.Count
                     Else
-                        cantidadSum = 10 - dtCabecera.Rows.Count
+                        cantidadSum = 11 - dtCabecera.Rows.Count
                     End If
 
                 Else
@@ -412,9 +412,10 @@ Partial Public Class Informes
             Next
 
         Catch ex As Exception
-            ' Any error is shown in a message box and then swallowed, so the partly filled dataset
-            ' is still returned.
+            ' Any error is shown in a message box and then swallowed; the dataset is cleared
+            ' so no partly filled invoice is returned.
             MsgBox(ex.ToString)
+            ds.Clear()
 
         Finally
             ser.Cerrar(sqlc)
