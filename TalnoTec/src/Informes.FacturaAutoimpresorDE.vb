@@ -169,8 +169,8 @@ WHERE S.CODSUCURSAL = " & suc
             ' Lines come in lineanumero order, so the printed order follows the line number.
             ' TOTALDESCUENTO is the per-item discount times the quantity.
             sql = " SELECT CODVENTA, Cantidad AS CANTIDADVENTA, lineanumero, PrecioUnitario AS PRECIOVENTABRUTO, 
-PrecioUnitario - porcentajeDescuento As PRECIOSANYCER, total As TOTALNETO, 
-PrecioUnitario - PorcentajeDescuento AS PRECIONETO, ImporteDescItems * Cantidad AS TOTALDESCUENTO, 
+PrecioUnitario - ImporteDescItems As PRECIOSANYCER, total As TOTALNETO, 
+PrecioUnitario - ImporteDescItems AS PRECIONETO, ImporteDescItems * Cantidad AS TOTALDESCUENTO, 
 TasaImpuesto AS IVA, porcentajedescuento AS PORCENDESCUENTO, Codigo AS CODIGOBARRA, 
 Descripcion AS DESPRODUCTO, liquidacionIva AS TOTALIVA, 
 (SELECT MAX(NUMMEDIDA) FROM UNIDADMEDIDA U WHERE U.CODUNIDADMEDIDADE = unidadMedida) AS NUMMEDIDA 
@@ -287,7 +287,8 @@ ORDER BY lineanumero "
                 ser.Cerrar(cnn)
             End Try
         Finally
-
+            If dar IsNot Nothing Then dar.Close()
+            ser.Cerrar(cnn)
         End Try
 
         Return ds

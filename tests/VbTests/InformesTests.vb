@@ -261,15 +261,18 @@ Public Class InformesTests
              "TOTALGRAVADA", 130000, "TOTALIVA", 11000, "TOTALDESCUENTO", 0, "CODCLIENTE", k, "CODMONEDA", k, "CODSUCURSAL", 1, "CODEMPRESA", k)
         Fila("VENTASDETALLE", "CODVENTA", k, "LINEANUMERO", 1, "CODPRODUCTO", k, "CANTIDADVENTA", 2, "PRECIOVENTABRUTO", 55000, "PRECIOVENTANETO", 55000, "IVA", 10)
         Fila("VENTASDETALLE", "CODVENTA", k, "LINEANUMERO", 2, "CODPRODUCTO", k + 1, "CANTIDADVENTA", 1, "PRECIOVENTABRUTO", 21000, "PRECIOVENTANETO", 21000, "IVA", 5)
+        Fila("VENTASDETALLE", "CODVENTA", k, "LINEANUMERO", 3, "CODPRODUCTO", k, "CANTIDADVENTA", 1, "PRECIOVENTABRUTO", 10000, "PRECIOVENTANETO", 9000, "[DESC]", 10, "IVA", 0)
         ' La sucursal cabe en un Short, y la cabecera electrónica toma el tipo de transacción 1.
         Fila("TIPOTRANSACCION", "CODTIPOTRANSACCION", 1, "DESTIPOTRANSACCION", "Venta de mercadería")
         Try
             Dim factura As DataSet = SinAvisos(Function() informe.ImpfacturaautoimpresorDE2(k, 0, "", True, 1))
             Dim filas As DataRowCollection = factura.Tables("Detalle").Rows
-            ' Las 2 líneas, 7 en blanco y los totales.
+            ' Las 3 líneas, 6 en blanco y los totales.
             Assert.Equal(10, filas.Count)
             Assert.Equal({"7840001", "7840002"}, {filas(0)("Campo4"), filas(1)("Campo4")})
             Assert.Equal({110000D, 21000D}, {CDec(filas(0)("Numero6")), CDec(filas(1)("Numero4"))})
+            ' El precio neto descuenta el importe del descuento por unidad, no su porcentaje.
+            Assert.Equal(9000D, CDec(filas(2)("Numero8")))
             Assert.Equal({1000D, 10000D}, {CDec(filas(9)("Numero16")), CDec(filas(9)("Numero17"))})
             ' La fecha y hora de emisión de la venta, en las dos formas de la factura.
             Dim emision As String = "15 DE MARZO DE 2024   " & dia.AddHours(10.5).ToLongTimeString
