@@ -118,7 +118,7 @@ Partial Public Class Informes
                     ' example, 10000 * 5 / 100 * 3 = 1500.
                     toTOTALdescexe = toTOTALdescexe + Math.Round((((dr("PRECIOVENTABRUTO") * dr("DESC")) / 100) * dr("CANTIDADDEVUELTA")), candecimales)
                     totaldesc = Math.Round((((dr("PRECIOVENTABRUTO") * dr("DESC")) / 100) * dr("CANTIDADDEVUELTA")), candecimales)
-                    row.Item("Numero1") = (dr("PRECIOVENTABRUTO") - totaldesc)
+                    row.Item("Numero1") = Math.Round((dr("PRECIOVENTABRUTO") - ((dr("PRECIOVENTABRUTO") * dr("DESC")) / 100)), candecimales)
                     row.Item("Numero2") = ((dr("PRECIOVENTABRUTO") * dr("CANTIDADDEVUELTA")) - totaldesc)
                     ' Numero4 collects the exempt total for the header.
                     Numero4 = Numero4 + ((dr("PRECIOVENTABRUTO") * dr("CANTIDADDEVUELTA")) - totaldesc)
@@ -155,10 +155,10 @@ Partial Public Class Informes
 
             ' Blank rows are only added when the return has at least one line. The loop runs from
             ' leyo to 13, so it adds 14 - leyo rows. For example, 5 lines get 9 blanks, making 14
-            ' rows. Exactly 13 lines get none.
+            ' rows. Exactly 13 lines get one.
             If dr.HasRows = True Then
 
-                If leyo < 13 Then
+                If leyo < 14 Then
 
                     i = leyo
 
@@ -183,9 +183,9 @@ Partial Public Class Informes
             row.Item("Campo1") = empDescripcion
             row.Item("Numero5") = candecimales
 
-            ' The date text is dd/mm/yyyy (CONVERT style 103). CDate parses it with the current
-            ' culture.
-            fechadoc = CDate(fecha)
+            ' The date text is dd/mm/yyyy (CONVERT style 103). It is parsed with that exact
+            ' pattern.
+            fechadoc = Date.ParseExact(fecha, "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             row.Item("Campo3") = CStr(fechadoc.Day) & " DE " & textomes(fechadoc.Month).ToUpper & " DE " & CStr(fechadoc.Year)
 
             row.Item("Campo7") = cliente
@@ -199,8 +199,8 @@ Partial Public Class Informes
             row.Item("Numero6") = total
             ' Prices include VAT, so the tax is the gross amount / 1.05 * 5 / 100. For example,
             ' 105000 gives 5000. At 10%, 110000 gives 10000.
-            iva5dec = CDec(Math.Round(((((toTOTALgravada5 - toTOTALdesc5) / 1.05) * 5) / 100), candecimales))
-            iva10dec = CDec(Math.Round(((((toTOTALgravada10 - toTOTALdesc10) / 1.1) * 10) / 100), candecimales))
+            iva5dec = CDec(Math.Round((((toTOTALgravada5 / 1.05) * 5) / 100), candecimales))
+            iva10dec = CDec(Math.Round((((toTOTALgravada10 / 1.1) * 10) / 100), candecimales))
 
             ' When both rates are present, the gap between the two rounded figures and the stored
             ' TOTALIVA goes into the 5% figure. The two then add up exactly. For example, 4762 +
