@@ -90,6 +90,7 @@ Where ID_DE = " & idDevolucion
 
             ' One header row is added for each row the view returns for this ID_DE.
             While (dar.Read)
+                fila = ds.Tables!Cabecera.NewRow
                 'Para el RUC del contribuyente emisor
 
                 Dim RUCEMISOR As String = funcion.ExecuteScalar("SELECT ISNULL(RTRIM(RUCCONTRIBUYENTE), '') FROM EMPRESA WHERE CODEMPRESA = " & 1 & " ")
@@ -304,13 +305,14 @@ WHERE S.CODSUCURSAL = " & NumSuc
                 MsgBox(ex.ToString)
             Finally
                 dar.Close()
-                ' The connection opened before the outer Try is closed only here.
+                ' The connection opened before the outer Try is closed here, or in the outer Finally if an error comes first.
                 ser.Cerrar(cnn)
             End Try
         Catch ex As Exception
 
         Finally
-
+            If dar IsNot Nothing Then dar.Close()
+            ser.Cerrar(cnn)
         End Try
 
         Return ds
