@@ -130,9 +130,8 @@ Partial Public Class Informes
         cmd.CommandTimeout = 0
         cmd.CommandText = sql
 
-        dr = cmd.ExecuteReader()
-
         Try
+            dr = cmd.ExecuteReader()
 
             While dr.Read
                 row = ds.Tables("Detalle").NewRow
@@ -195,7 +194,7 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
 
