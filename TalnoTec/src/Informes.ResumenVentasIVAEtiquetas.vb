@@ -131,8 +131,8 @@ Partial Public Class Informes
         For lnI = 1 To lnLong
             lnAsc = Asc(Mid(lcRet, lnI, 1)) - 32
 
-            If Not lnAsc >= 0 And lnAsc <= 99 Then
-                lcRet = Replace(lcRet, lnI, 1, " ")
+            If Not (lnAsc >= 0 And lnAsc <= 99) Then
+                lcRet = Left(lcRet, lnI - 1) & " " & Mid(lcRet, lnI + 1)
                 lnAsc = Asc(Mid(lcRet, lnI, 1)) - 32
             End If
             lnCheckSum = lnCheckSum + (lnAsc * lnI)
