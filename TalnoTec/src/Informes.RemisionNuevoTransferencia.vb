@@ -169,8 +169,8 @@ LEFT OUTER JOIN PRESUPUESTOVENTAS PV on VE.CODPRESUPUESTO=PV.CODPRESUPUESTO
             If dar IsNot Nothing Then dar.Close()
         End Try
         sql = ""
-        ' The detail lines are filtered only by company, note number and delivery date, not by
-        ' voucher type. Every note sharing that number and date contributes lines.
+        ' The detail lines are filtered by company, note number and delivery date, and by voucher
+        ' type when num_comprobante is non-empty, as in the header query.
         sql = " SELECT  RE.NUMREMISION AS REMISION, 
   /* RTRIM(P.DESPRODUCTO) AS PRODUCTO, RED.CANTIDAD, L.NUMLINEA AS NUMLINEA, L.DESLINEA AS DESCRIPCIONLINEA, UM.DESMEDIDA AS DESMEDIDA */
   RTRIM(LTRIM(P.DESPRODUCTO)) +' COD. BARRA: ' + ISNULL(RTRIM(LTRIM(P.CODIGOBARRA)),'') 
@@ -189,7 +189,13 @@ LEFT OUTER JOIN PRESUPUESTOVENTAS PV on VE.CODPRESUPUESTO=PV.CODPRESUPUESTO
  LEFT OUTER JOIN TIPOCOMPROBANTE TC on RE.CODCOMPROBANTE = TC.CODCOMPROBANTE
  where RE.CODEMPRESA = " & EmpCodigo & "
  and RE.NUMREMISION = @NumRemision 
- and RE.FECHAENTREGA = @fechaRemision order by RED.LINEANUMERO 
+ and RE.FECHAENTREGA = @fechaRemision 
+"
+        If num_comprobante <> "" Then
+            sql = sql & " and TC.NUMTIPOCOMPRO = @num_comprobante 
+"
+        End If
+        sql = sql & " order by RED.LINEANUMERO 
 "
         Try
             Dim dt As New DataTable("DETALLE")
@@ -198,6 +204,7 @@ LEFT OUTER JOIN PRESUPUESTOVENTAS PV on VE.CODPRESUPUESTO=PV.CODPRESUPUESTO
                 da = New SqlDataAdapter(sql, cnn)
                 da.SelectCommand.Parameters.AddWithValue("@NumRemision", If(NumRemision, ""))
                 da.SelectCommand.Parameters.AddWithValue("@fechaRemision", If(fechaRemision, ""))
+                da.SelectCommand.Parameters.AddWithValue("@num_comprobante", If(num_comprobante, ""))
                 ' If Fill fails, dt stays empty and no detail rows are added, but the header rows
                 ' remain.
                 da.Fill(dt)
@@ -221,7 +228,7 @@ LEFT OUTER JOIN PRESUPUESTOVENTAS PV on VE.CODPRESUPUESTO=PV.CODPRESUPUESTO
                     End If
                 Next
             Catch ex As Exception
-
+                MsgBox(ex.ToString())
             Finally
                 dt.Dispose()
                 If dar IsNot Nothing Then dar.Close()
@@ -286,7 +293,7 @@ LEFT JOIN MOTIVOEMISION MT ON R.CODMOTIVOEMISION = MT.CODMOTIVOEMISION
 LEFT JOIN SUCURSAL SO ON T.CODSUCURSAL = SO.CODSUCURSAL 
 LEFT JOIN SUCURSAL SD ON T.SUCURSALDESTINO = SD.CODSUCURSAL 
 LEFT JOIN TIPOCOMPROBANTE TCF ON T.CODCOMPROBANTE = TCF.CODCOMPROBANTE 
- WHERE r.NUMREMISION = @NumRemision AND T.CODCOMPROBANTE = " & codcomprobante & "
+ WHERE R.CODEMPRESA = " & EmpCodigo & " AND r.NUMREMISION = @NumRemision AND T.CODCOMPROBANTE = " & codcomprobante & "
  AND R.FECHAENTREGA = @fechaRemision AND R.CODCOMPROBANTE = @num_comprobante"
         Try
             ds.ReadXml(Direccion)
@@ -312,7 +319,9 @@ LEFT JOIN TIPOCOMPROBANTE TCF ON T.CODCOMPROBANTE = TCF.CODCOMPROBANTE
                     FechaVenta = dar.Item("FECHATRANSFERENCIA")
 
                 Else
-
+                    Pw7 = ""
+                    NumComprobante = ""
+                    FechaVenta = ""
                 End If
 
                 dr.Item("Campo1") = dar.Item("FECHAREMISION")
@@ -379,7 +388,7 @@ And RE.NUMREMISION = @NumRemision AND RE.CODCOMPROBANTE =@num_comprobante And RE
                     End If
                 Next
             Catch ex As Exception
-
+                MsgBox(ex.ToString())
             Finally
                 dt.Dispose()
                 If dar IsNot Nothing Then dar.Close()
