@@ -265,11 +265,11 @@ Partial Public Class Informes
                     mDataRow!Campo31 = "Impreso"
                 End If
                 ' These three assignments replace the branch values set from the header query
-                ' above, and the last write wins. Campo39 ends up holding the address and Campo40
-                ' the telephone.
+                ' above, and the last write wins. Campo39 ends up holding the telephone and Campo40
+                ' the address.
                 mDataRow!Campo38 = desSucursal
-                mDataRow!Campo39 = direccionSucursal
-                mDataRow!Campo40 = telefonoSucursal
+                mDataRow!Campo39 = telefonoSucursal
+                mDataRow!Campo40 = direccionSucursal
                 mDataRow!numero2 = dar!GRUPO
 
                 dts.Tables("Cabecera").Rows.Add(mDataRow)
@@ -329,7 +329,8 @@ Partial Public Class Informes
             End Try
         Catch ex As Exception
         Finally
-
+            If dar IsNot Nothing Then dar.Close()
+            cn.Cerrar(cnn)
         End Try
         ' The dataset is returned even after a failure, so a caller cannot tell a complete note
         ' from a partial one.
