@@ -478,7 +478,8 @@ Partial Public Class Informes
                 Abd.Cerrar(cnn)
             End Try
         Catch ex As Exception
-
+            If dar IsNot Nothing Then dar.Close()
+            Abd.Cerrar(cnn)
         Finally
 
         End Try
