@@ -287,6 +287,8 @@ WHERE FC.CODINGRESO = ", codIngreso) & ""
         Catch ex As Exception
 
         Finally
+            If dar IsNot Nothing Then dar.Close()
+            ser.Cerrar(cnn)
         End Try
         Return ds
     End Function
