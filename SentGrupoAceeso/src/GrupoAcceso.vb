@@ -25,14 +25,14 @@ Public Class GrupoAcceso
         cnn = New SqlConnection
         cnn = ser.Abrir()
         Dim cmd As SqlCommand = cnn.CreateCommand
-        myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarGrupos")
-        cmd.Connection = cnn
-        cmd.Transaction = myTrans
-
-        ' The new group code is the value Maximo returns plus one; if it returns 7, the group is
-        ' stored as 8.
-        CodSistemas = sentFuncion.Maximo("CODIGO_GRUPO", "GRUPO_ACCESO") + 1
         Try
+            myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarGrupos")
+            cmd.Connection = cnn
+            cmd.Transaction = myTrans
+
+            ' The new group code is the value Maximo returns plus one; if it returns 7, the group is
+            ' stored as 8.
+            CodSistemas = sentFuncion.Maximo("CODIGO_GRUPO", "GRUPO_ACCESO") + 1
             sql = ""
             sql = " INSERT INTO GRUPO_ACCESO(CODIGO_GRUPO, CODUSUARIO, " & _
                   "CODEMPRESA, NUMGRUPO, DESCRIPCION, FECGRA, NIVELGRUPO) " & _
@@ -53,8 +53,8 @@ Public Class GrupoAcceso
                 ' Rolls back by the name given in BeginTransaction; either way the caller only
                 ' sees False.
                 myTrans.Rollback("InsertarGrupos")
-            Catch exRollback As SqlException
-                If (myTrans.Connection IsNot Nothing) Then
+            Catch exRollback As Exception
+                If (myTrans IsNot Nothing AndAlso myTrans.Connection IsNot Nothing) Then
                     Return False
                 End If
             End Try
@@ -130,7 +130,7 @@ Public Class GrupoAcceso
 
             Try
                 myTrans.Rollback("ModificarGrupos")
-            Catch exRollback As SqlException
+            Catch exRollback As Exception
                 If (myTrans.Connection IsNot Nothing) Then
                     Return False
                 End If
@@ -153,8 +153,11 @@ Public Class GrupoAcceso
         sql = "SELECT CODIGO_GRUPO FROM GRUPO_ACCESO WHERE CODEMPRESA = " & Codigo_De_Empresa & " ORDER BY CODIGO_GRUPO"
         da = New SqlDataAdapter(sql, cnn)
         ds = New DataSet
-        da.Fill(ds)
-        ser.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+        End Try
         Return ds
     End Function
 
@@ -169,8 +172,11 @@ Public Class GrupoAcceso
         sql = " SELECT RTRIM(S.NUMGRUPO) AS NUMGRUPO, RTRIM(S.DESCRIPCION) AS DESCRIPCION,   S.NIVELGRUPO AS GRUPO, FECGRA   FROM GRUPO_ACCESO S WHERE S.CODEMPRESA = " & CODEMPRESA & " AND  S.CODIGO_GRUPO = " & Codigo & " "
         da = New SqlDataAdapter(sql, cnn)
         ds = New DataSet
-        da.Fill(ds)
-        ser.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+        End Try
         Return ds
     End Function
 End Class
