@@ -16,8 +16,8 @@ Public Class Backup
 #Region " Variables "
 
     ''' <summary>
-    ''' Set only when the folder dialog returns OK. Text typed into TextBox3 by hand is never copied
-    ''' here, and it is this value that the backup uses.
+    ''' Set when the folder dialog returns OK and when the text in TextBox3 changes. It is this
+    ''' value that the backup uses.
     ''' </summary>
     Dim Direccion As String
 #End Region
@@ -190,6 +190,9 @@ Public Class Backup
         If KeyAscii = 0 Then
             e.Handled = True
         End If
+    End Sub
+    Private Sub TextBox3_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox3.TextChanged
+        Direccion = TextBox3.Text
     End Sub
     Private Sub TextBox3_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox3.KeyDown
         If e.KeyCode = Keys.F9 Then
