@@ -225,7 +225,7 @@ Public Class Desencrypta
 
                 Dim NombreAntiguo As String = Nothing
                 xLen = Len(TextBox1.Text.Trim)
-                While xLen >= 0
+                While xLen > 0
 
                     If TextBox1.Text.Substring(xLen - 1, 1) <> "\" Then
                         NombreAntiguo = TextBox1.Text.Substring(0, xLen - 1)
@@ -248,18 +248,23 @@ Public Class Desencrypta
                 Dim resp As New frmMensaje
                 resp.lblMensaje.Text = "Desea desencryptar desde la dirección " & TextBox1.Text.Trim & "?"
                 resp.ShowDialog()
+                Try
                 If resp.DialogResult = Windows.Forms.DialogResult.Yes Then
                     Me.cmdDes.Enabled = False
                     Dim fs = CreateObject("Scripting.FileSystemObject")
-                    If fs.FileExists(FolderBrowserDialog1.SelectedPath & "\temp.xml") = True Then
-                        System.IO.File.Delete(FolderBrowserDialog1.SelectedPath & "\temp.xml")
+                    If fs.FileExists(TextBox2.Text.Trim & "\temp.xml") = True Then
+                        System.IO.File.Delete(TextBox2.Text.Trim & "\temp.xml")
                     End If
 
-                    encryp.DecryptFile(OpenFileDialog1.FileName, FolderBrowserDialog1.SelectedPath & "\temp.xml", sSecretKey)
+                    encryp.DecryptFile(TextBox1.Text.Trim, TextBox2.Text.Trim & "\temp.xml", sSecretKey)
                     Mensaje("Archivo Desencryptado")
                 End If
-                Call resp.Dispose()
-                Me.cmdDes.Enabled = True
+                Catch ex As Exception
+                    Mensaje("Se ha producido un error desencryptando el archivo.")
+                Finally
+                    Call resp.Dispose()
+                    Me.cmdDes.Enabled = True
+                End Try
             End If
         End If
     End Sub
@@ -321,7 +326,7 @@ Public Class Desencrypta
 
                 Dim NombreAntiguo As String = Nothing
                 xLen = Len(TextBox1.Text.Trim)
-                While xLen >= 0
+                While xLen > 0
 
                     If TextBox1.Text.Substring(xLen - 1, 1) <> "\" Then
                         NombreAntiguo = TextBox1.Text.Substring(0, xLen - 1)
@@ -343,18 +348,23 @@ Public Class Desencrypta
                 Dim resp As New frmMensaje
                 resp.lblMensaje.Text = "Desea encryptar desde la dirección " & TextBox1.Text.Trim & "?"
                 resp.ShowDialog()
+                Try
                 If resp.DialogResult = Windows.Forms.DialogResult.Yes Then
                     Me.cmdDes.Enabled = False
                     Dim fs = CreateObject("Scripting.FileSystemObject")
-                    If fs.FileExists(FolderBrowserDialog1.SelectedPath & "\total.xml") = True Then
-                        System.IO.File.Delete(FolderBrowserDialog1.SelectedPath & "\total.xml")
+                    If fs.FileExists(TextBox2.Text.Trim & "\total.xml") = True Then
+                        System.IO.File.Delete(TextBox2.Text.Trim & "\total.xml")
                     End If
 
-                    encryp.EncryptFile(OpenFileDialog1.FileName, FolderBrowserDialog1.SelectedPath & "\Total.xml", sSecretKey)
+                    encryp.EncryptFile(TextBox1.Text.Trim, TextBox2.Text.Trim & "\Total.xml", sSecretKey)
                     Mensaje("Archivo Encryptado")
                 End If
-                Call resp.Dispose()
-                Me.cmdDes.Enabled = True
+                Catch ex As Exception
+                    Mensaje("Se ha producido un error encryptando el archivo.")
+                Finally
+                    Call resp.Dispose()
+                    Me.cmdDes.Enabled = True
+                End Try
             End If
         End If
     End Sub
@@ -382,7 +392,7 @@ Public Class Desencrypta
     Private Sub TextBox2_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox2.KeyDown
         Select Case e.KeyCode
             Case Keys.Up
-                TextBox2.Focus()
+                TextBox1.Focus()
                 e.Handled = True
             Case Keys.Down
                 Button1.Focus()
