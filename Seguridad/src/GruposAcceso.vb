@@ -320,8 +320,9 @@ Public Class GruposAcceso
         TextBox2.DataBindings.Add(New Binding("Text", DsMover, "TABLE.DESCRIPCION"))
         Label100.DataBindings.Add(New Binding("Text", DsMover, "TABLE.FECGRA"))
         Grupo_usuario = Principal.funcion.Descripcion_Tabla("NIVELGRUPO", "GRUPO_ACCESO", "CODIGO_GRUPO", TextBox1.Tag, Principal.EmpCodigo)
-        ' The level comes from a separate lookup. A value other than 1, 2 or 3 leaves the radio
-        ' buttons as they were.
+        ' The level comes from a separate lookup. A value other than 1, 2 or 3 leaves all radio
+        ' buttons unchecked.
+        RadioButton1.Checked = False : RadioButton2.Checked = False : RadioButton3.Checked = False
         If Grupo_usuario = "1" Then RadioButton1.Checked = True
         If Grupo_usuario = "2" Then RadioButton2.Checked = True
         If Grupo_usuario = "3" Then RadioButton3.Checked = True
@@ -340,6 +341,7 @@ Public Class GruposAcceso
         TextBox2.DataBindings.Add(New Binding("Text", DsMover, "TABLE.DESCRIPCION"))
         Label100.DataBindings.Add(New Binding("Text", DsMover, "TABLE.FECGRA"))
         Grupo_usuario = Principal.funcion.Descripcion_Tabla("NIVELGRUPO", "GRUPO_ACCESO", "CODIGO_GRUPO", TextBox1.Tag, Principal.EmpCodigo)
+        RadioButton1.Checked = False : RadioButton2.Checked = False : RadioButton3.Checked = False
         If Grupo_usuario = "1" Then RadioButton1.Checked = True
         If Grupo_usuario = "2" Then RadioButton2.Checked = True
         If Grupo_usuario = "3" Then RadioButton3.Checked = True
@@ -404,7 +406,7 @@ Public Class GruposAcceso
             cmdGrabar.Text = "&Grabar"
         Else
             ' After an insert, the list is reloaded and the last row of the new list is shown.
-            Limpiar() : VerificarDatos()
+            Limpiar() : VerificarDatos() : TextBox1.Enabled = False
             Me.BindingContext.Item(ds, "Table").Position = Me.BindingContext.Item(ds, "Table").Count - 1
             AsignarDataBinds(ds)
         End If
@@ -415,6 +417,7 @@ Public Class GruposAcceso
 
         If cmdGrabar.Text = "&Grabar Mod." Then
             cmdGrabar.Text = "&Grabar"
+            Call AsignarDataBindsBuscar(CLng(Val(TextBox1.Tag)))
         Else
             Call Limpiar() : VerificarDatos()
         End If
