@@ -14,7 +14,7 @@ Public Class Importador
     Dim sentCadena As New Cadenas
     Dim strTemp(999999) As String
     Dim strTempId As Integer = 0
-    Dim QueArchivo As Integer = 1
+    Dim QueArchivo As Integer = 0
     Dim Cantidad As Long
     Dim NombreArchivo As String
     Public Sub Mensaje(ByVal mensaje_desplegar As String)
@@ -109,6 +109,7 @@ Public Class Importador
                         End If
 
                         strTempId = 0
+                        Array.Clear(strTemp, 0, strTemp.Length)
 
                         Cantidad = 0
                         Do While Not EOF(2) 'Realiza el ciclo hasta el final del archivo
@@ -143,7 +144,7 @@ Public Class Importador
                         Mensaje("Se ha producido un error abriendo el archivo.")
                     Finally
                         Try
-                            FileClose(2) 'cierr el archivo temporal
+                            FileClose(1, 2) 'cierr el archivo temporal
                             File.Delete(app_path & "\temp.gr") ' elimino el archivo temporal
                         Catch ex As Exception
                         End Try
@@ -331,7 +332,7 @@ Public Class Importador
         Dim i As Long
         Dim Dir As String
         i = Len(TextBox1.Text.Trim)
-        Do While i >= 0
+        Do While i > 0
             If TextBox1.Text.Substring(i - 1, 1) <> "\" Then
                 Dir = TextBox1.Text.Substring(0, i - 1)
             Else
@@ -460,8 +461,8 @@ Public Class Importador
                 datosRdr.Close()
             End Try
         Finally
+            objConn.Close()
         End Try
-        objConn.Close()
     End Sub
 
     Public Sub ImportarLeer()
@@ -474,6 +475,7 @@ Public Class Importador
         Dim abr As New ABD
         con = abr.Abrir
         orden = fun.MaximoMas1("CODPLANCUENTAMOD", "PLANES", con)
+        con.Close()
         InsertSql = "INSERT INTO PLANES(CODPLANCUENTAMOD, CODMODELO, NUMPLANCUENTAMOD, DESPLANCUENTAMOD, TIPOCUENTAMOD, ASENTABLEMOD, NIVELCUENTAMOD, SUBCUENTAMOD, USUGRA, FECGRA) " & " "
         orden = orden - 1
         Dim codigo As String
@@ -616,9 +618,8 @@ Public Class Importador
                         datosRdr.Close()
                     End Try
                 Finally
-
+                    objConn.Close()
                 End Try
-                objConn.Close()
             Catch
                 TextBox4.Text = 0
             Finally
