@@ -303,6 +303,7 @@ Public Class MDISecuridad2
             Formulario.Style = Me.Style
             Formulario.Icon = Me.Icon
             Formulario.ShowDialog()
+            Formulario.Dispose()
         Else
             MsgBox("Sólo puede ingresar el Administrador del Sistema", vbCritical, "Seguridad")
         End If
@@ -364,6 +365,7 @@ Public Class MDISecuridad2
         Else
             MsgBox("Sólo puede ingresar el Administrador del Sistema", vbCritical, "Seguridad")
         End If
+        Formulario.Dispose()
     End Sub
 
     Private Sub BackupToolStripMenuItem_Click_1(sender As Object, e As EventArgs) Handles BackupToolStripMenuItem.Click
