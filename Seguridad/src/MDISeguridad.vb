@@ -100,6 +100,7 @@ Public Class MDISeguridad
         Else
             MsgBox("Sólo puede ingresar el Administrador del Sistema", MsgBoxStyle.Critical, "Seguridad")
         End If
+        SisStock.Dispose()
 
     End Sub
 
