@@ -128,19 +128,19 @@ Public Class MovimientosActPorFecha
         Next
         If ok = False Then
             Dim oNode1, oNode2, oNode3 As System.Xml.XmlNode
-            oNode1 = oNode.Clone
+            oNode1 = NuevoNodo(oDocument)
             oNode1.Attributes.GetNamedItem("key").Value = Me.Name.ToString
             oNode1.Attributes.GetNamedItem("value").Value = "0"
 
             oDocument.Item("configuration").Item("Usuario").InsertAfter(oNode1, oNode)
 
-            oNode2 = oNode.Clone
+            oNode2 = NuevoNodo(oDocument)
             oNode2.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1"
             oNode2.Attributes.GetNamedItem("value").Value = Color1
 
             oDocument.Item("configuration").Item("Usuario").InsertAfter(oNode2, oNode1)
 
-            oNode3 = oNode.Clone
+            oNode3 = NuevoNodo(oDocument)
             oNode3.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2"
             oNode3.Attributes.GetNamedItem("value").Value = Color2
 
@@ -150,6 +150,13 @@ Public Class MovimientosActPorFecha
         oDocument.Save(resources.FullName)
 
     End Sub
+
+    Private Function NuevoNodo(ByVal oDocument As System.Xml.XmlDocument) As System.Xml.XmlNode
+        Dim oElem As System.Xml.XmlElement = oDocument.CreateElement("add")
+        oElem.SetAttribute("key", "")
+        oElem.SetAttribute("value", "")
+        Return oElem
+    End Function
 
     Private Sub Salir(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim KeyAscii As Short = CShort(Asc(e.KeyChar))
