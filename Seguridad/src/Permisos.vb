@@ -179,6 +179,7 @@ Public Class Permisos
         Try
             CargarSistemas()
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         End Try
 
@@ -717,7 +718,9 @@ Public Class Permisos
                 End If
 
             End If
+        Catch ex As IndexOutOfRangeException
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
         End Try
     End Sub
