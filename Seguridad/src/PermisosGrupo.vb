@@ -207,9 +207,10 @@ Public Class PermisosGrupo
 
         Try
 
-            ' If loading the systems fails, the combo stays empty and the error is not shown.
+            ' If loading the systems fails, the combo stays empty and the error is shown.
             Call CargarSistemas()
         Catch ex As Exception
+            MsgBox(ex.ToString)
         End Try
 
         Label1.Font = New System.Drawing.Font("Microsoft Sans Serif", 12.0!, System.Drawing.FontStyle.Bold)
@@ -780,8 +781,9 @@ Public Class PermisosGrupo
                 End If
 
             End If
+        Catch ex As IndexOutOfRangeException
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
 
         Finally
 
