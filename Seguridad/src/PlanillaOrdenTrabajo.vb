@@ -52,6 +52,7 @@ Public Class PlanillaOrdenTrabajo
         Catch
         Finally
             If br IsNot Nothing Then
+                br.Dispose()
             End If
         End Try
     End Sub
@@ -113,11 +114,9 @@ Public Class PlanillaOrdenTrabajo
         FlatComboBox1.Items.Clear()
         TextBox1.Text = directorio
         If directorio <> "" Then
-            ' The sheet list is filled before focus moves to the combo, because Join waits for the
-            ' worker.
-            Dim oThread As New System.Threading.Thread(AddressOf LeerOtroT)
-            oThread.Start()
-            oThread.Join()
+            ' The sheet list is filled before focus moves to the combo, because the sheets are
+            ' read on the UI thread.
+            LeerOtroT()
             Me.Refresh()
         End If
         FlatComboBox1.Focus()
@@ -146,6 +145,7 @@ Public Class PlanillaOrdenTrabajo
 
     Private Sub Leerotro(ByVal PathLibro As String)
         Me.Refresh()
+        On Error GoTo ErrHandler
         Dim appXL As Object 'Aplicación Excel
         Dim libroXL As Object 'Libro Excel
         Dim hoja As Object 'Hoja Excel
@@ -276,11 +276,9 @@ ErrHandler:
             End If
 
             Me.Cursor = Cursors.WaitCursor
-            ' Join holds the UI thread until the import and its message box finish. The form
+            ' The import and its message box run on the UI thread and finish first. The form
             ' closes with OK only after that, whatever the import reported.
-            hilo = New System.Threading.Thread(AddressOf LeerArchivoT)
-            hilo.Start()
-            hilo.Join()
+            LeerArchivoT()
             Me.Cursor = Cursors.Default
 
 
@@ -587,9 +585,8 @@ ErrHandler:
         ' list as it is.
         directorio = TextBox1.Text
         If directorio <> "" Then
-            Dim oThread As New System.Threading.Thread(AddressOf LeerOtroT)
-            oThread.Start()
-            oThread.Join()
+            FlatComboBox1.Items.Clear()
+            LeerOtroT()
             Me.Refresh()
         End If
         FlatComboBox1.Focus()
