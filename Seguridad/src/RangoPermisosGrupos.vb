@@ -78,12 +78,12 @@ Public Class RangoPermisosGrupos
                     End If
                 End If
 
-                ' Colours are read from the MadreColor1 and MadreColor2 keys.
-                If calibre_lista.Attributes.GetNamedItem("key").Value = "MadreColor1" Then
+                ' Colours are read from the form's name followed by Color1 or Color2.
+                If calibre_lista.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color1" Then
                     Me.TopLeftColor.Color = System.Drawing.Color.FromName(CStr(calibre_lista.Attributes.GetNamedItem("value").Value.ToString))
                 End If
 
-                If calibre_lista.Attributes.GetNamedItem("key").Value = "MadreColor2" Then
+                If calibre_lista.Attributes.GetNamedItem("key").Value = Me.Name.ToString & "Color2" Then
                     Me.BottomRightColor.Color = System.Drawing.Color.FromName(CStr(calibre_lista.Attributes.GetNamedItem("value").Value.ToString))
                 End If
 
