@@ -242,8 +242,8 @@ Public Class SISTEMAS
         TextBox3.Text = ""
         TextBox1.Tag = 0
         txtNroVersion.Text = ""
-        Me.Label5.Text = MonthCalendar1.SelectionStart
         MonthCalendar1.SelectionStart = Date.Today
+        Me.Label5.Text = MonthCalendar1.SelectionStart
         Me.DateTimePicker1.Value = Date.Parse(Now().ToShortTimeString)
 
     End Sub
@@ -416,6 +416,7 @@ Public Class SISTEMAS
         CargarDatos = True
         If cmdGrabar.Text = "&Grabar Mod." Then
             cmdGrabar.Text = "&Grabar"
+            AsignarDataBindsBuscar(CLng(Val(TextBox1.Text)))
         Else
             Limpiar()
             VerificarDatos()
@@ -429,8 +430,10 @@ Public Class SISTEMAS
         Dim dlg As New frmMensaje
         dlg.lblMensaje.Text = "Esta seguro de eliminar el Sistema " & TextBox3.Text & "?"
         dlg.ShowDialog()
+        Dim respuesta As Windows.Forms.DialogResult = dlg.DialogResult
+        dlg.Dispose()
         ' Only an explicit Yes deletes.
-        If dlg.DialogResult = Windows.Forms.DialogResult.Yes Then
+        If respuesta = Windows.Forms.DialogResult.Yes Then
             If objSistemas.Eliminar(CLng(TextBox1.Text)) = True Then
                 Limpiar()
                 CargarDatos = True
