@@ -153,8 +153,11 @@ Public Class Servidor
         ' Total.xml beside the executable is decrypted to a plain text file under D:\UltimoTotal.
         ' The connection fields are written into that text, which is then encrypted again, so
         ' these steps must stay in this order.
-        encryp.DecryptFile(ruta + "\Total.xml", "D:\UltimoTotal\Total.Txt", sSecretKey)
-        Button1.Enabled = True
+        Try
+            encryp.DecryptFile(ruta + "\Total.xml", "D:\UltimoTotal\Total.Txt", sSecretKey)
+        Finally
+            Button1.Enabled = True
+        End Try
         ' This plain text path must match the decrypt target above and the encrypt source below.
         carpeta = "D:\UltimoTotal\Total.Txt"
         Coneccion.Cliente = FlatTextBox2.Text
@@ -166,9 +169,12 @@ Public Class Servidor
         ' The encrypted result goes to D:\UltimoTotal\Total.xml. The Total.xml beside the
         ' executable, decrypted above, is left as it was.
         encryp.EncryptFile("D:\UltimoTotal\Total.Txt", "D:\UltimoTotal\Total.xml", sSecretKey)
+        File.Delete("D:\UltimoTotal\Total.Txt")
         ' The WinRAR "a" command adds Total.xml to D:\UltimoTotal\Total.rar, creating the archive
         ' if it is absent. This is the file Button3 uploads.
-        Process.Start("winrar.exe", "a -r D:\UltimoTotal\Total.rar Total.xml ")
+        Dim psi As New ProcessStartInfo("winrar.exe", "a -r D:\UltimoTotal\Total.rar Total.xml ")
+        psi.WorkingDirectory = "D:\UltimoTotal"
+        Process.Start(psi).WaitForExit()
         File.Delete("D:\UltimoTotal\Total.xml")
         MsgBox("Se procedio a la modificacion del Total", MsgBoxStyle.OkOnly)
 
@@ -323,6 +329,7 @@ Public Class Servidor
         Dim archivo As New IO.FileInfo(fichero)
 
         Dim req As Net.WebRequest = Net.WebRequest.Create(New Uri(destino))
+        req.Method = Net.WebRequestMethods.Ftp.UploadFile
         req.Credentials = New Net.NetworkCredential(usuario, password)
         req.ContentLength = archivo.Length
 
@@ -333,9 +340,10 @@ Public Class Servidor
         Dim l As Integer
 
         Dim stream As IO.FileStream = archivo.OpenRead
+        Dim stream_datos As IO.Stream = Nothing
         Try
             'Informamos que se va a proceder a enviar el archivo
-            Dim stream_datos As IO.Stream = req.GetRequestStream()
+            stream_datos = req.GetRequestStream()
 
             l = stream.Read(b, 0, 2048)
             'Realizamos un bucle que vaya pasando los datos al servido FTP
@@ -346,12 +354,16 @@ Public Class Servidor
 
             stream_datos.Close()
             stream.Close()
+            req.GetResponse().Close()
 
             Return String.Empty
         Catch ex As Exception
 
             Return ex.Message
 
+        Finally
+            If Not stream_datos Is Nothing Then stream_datos.Close()
+            stream.Close()
         End Try
 
     End Function
