@@ -155,6 +155,7 @@ Public Class Sucursal
 		txtDireccion.Text = ""
 		txtTelefono.Text = ""
 		txtCodSucursal.Text = ""
+		txtCodSucursal.Tag = 0
 		Label7.Text = ""
 		Try
 			CargarZona()
@@ -329,6 +330,7 @@ Public Class Sucursal
 		CargarDatos = True
 		If cmdGrabar.Text = "&Grabar Mod." Then
 			cmdGrabar.Text = "&Grabar"
+			AsignarDataBindsBuscar(CLng(Val(txtNumSucursal.Tag)))
 		Else
 			Call Limpiar()
 			Call VerificarDatos()
