@@ -446,7 +446,7 @@ Public Class Usuarios
     Private Sub TextBox1_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox1.KeyDown
         Select Case e.KeyCode
             Case Keys.Up
-                TextBox3.Focus()
+                TextBox4.Focus()
                 e.Handled = True
             Case Keys.Down
                 TextBox2.Focus()
@@ -486,7 +486,7 @@ Public Class Usuarios
             End If
         ElseIf cmdGrabar.Text = "&Grabar Mod." Then
             Dato = funcion.Descripcion_Tabla("DESUSUARIO", "USUARIO", "CODUSUARIO <> " & TextBox1.Tag & " AND DESUSUARIO", TextBox1.Text.Trim, EmpCodigo)
-            If Dato <> "0" Then
+            If Dato <> "0" AndAlso Dato <> "" Then
                 Mensaje("Usuario ya existe")
                 TextBox1.Text = ""
                 TextBox1.Focus()
