@@ -545,7 +545,7 @@ Public Class UsuariosContraseña
     End Sub
 
     Private Sub TextBox4_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox4.Validated
-        Dim Ver As Integer = 1
+        Static Ver As Integer = 1
         Dim Funciones As New Funcion.Funcion
         If Ver <= 3 Then
             Dim tDatos As SqlDataReader
@@ -562,9 +562,9 @@ Public Class UsuariosContraseña
                 MsgBox("Verifique su clave, vuelva a intentarlo", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, "Error")
                 UsuCodigo = 0
             Finally
+                tDatos.Close()
                 If UsuCodigo = 0 Then
                     Ver += 1
-                    tDatos.Close()
                     Funciones.usuario(TextBox1.Text, TextBox4.Text, EmpCodigo).Close()
                     TextBox4.Focus()
                 End If
@@ -576,7 +576,7 @@ Public Class UsuariosContraseña
         If Ver <= 3 And UsuCodigo = 0 Then
             MsgBox("Verifique su clave, vuelva a intentarlo", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, "Error")
             TextBox4.Focus()
-        ElseIf Ver > 3 Then
+        ElseIf Ver = 4 Then
             Me.Close()
         End If
 
