@@ -48,6 +48,7 @@ Partial Class myCrystalReportViewer
                 ' Type match is exact, so a control derived from StatusBar is not found.
                 If oControl.GetType Is oStatusBar.GetType Then
                     DisplayStatusbar = CType(oControl, System.Windows.Forms.StatusBar).Visible
+                    oStatusBar.Dispose()
                     Exit Property
                 End If
             Next
@@ -71,6 +72,7 @@ Partial Class myCrystalReportViewer
                 End If
             Next
 
+            oStatusBar.Dispose()
             oStatusBar = Nothing
         End Set
     End Property
