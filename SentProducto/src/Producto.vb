@@ -184,7 +184,7 @@ Partial Public Class Producto
             ' NULL.
             If direccionImagen <> "" Then
                 file = New FileStream(direccionImagen, FileMode.Open)
-                ReDim datos(file.Length)
+                ReDim datos(file.Length - 1)
                 file.Read(datos, 0, file.Length)
 
                 sql = ""
@@ -232,6 +232,7 @@ Partial Public Class Producto
             ' Finally also runs after Return True, so parameters are cleared and the connection is
             ' closed on every path.
             cmd.Parameters.Clear()
+            If file IsNot Nothing Then file.Close()
             ser.Cerrar(sqlc)
         End Try
 
@@ -361,7 +362,7 @@ Partial Public Class Producto
             ' removed. To keep a picture, the caller must pass its path again.
             If direccionImagen <> "" Then
                 file = New FileStream(direccionImagen, FileMode.Open)
-                ReDim datos(file.Length)
+                ReDim datos(file.Length - 1)
                 file.Read(datos, 0, file.Length)
 
                 sql = ""
@@ -399,6 +400,7 @@ Partial Public Class Producto
             Return False
         Finally
             cmd.Parameters.Clear()
+            If file IsNot Nothing Then file.Close()
             ser.Cerrar(sqlc)
         End Try
 

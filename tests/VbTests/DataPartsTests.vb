@@ -318,8 +318,13 @@ Public Class DataPartsTests
         Assert.Equal("15/03/2024", fila("FECHAINGRESO"))
         Assert.Equal("1,0,0", Marcas(Auditado("Producto", "%" & barra & " %").Rows(0)))
 
+        ' La imagen se guarda tal como está en el archivo.
+        Dim imagen As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllBytes(imagen, {1, 2, 3})
         Assert.True(p.Modificar(codigo, "O", 0, familia, linea, CStr(rubro), "", "", "", "", CInt(Iva()), CInt(medida), CStr(estado), CInt(Moneda()), CInt(descuento),
-                                "0", "0", "0", "leche descremada", "15/03/2024", 0, "2.000", "1.234,5", "1.500", "5", "10", "100", barra, "1", "1", "1", "", Usu, Emp))
+                                "0", "0", "0", "leche descremada", "15/03/2024", 0, "2.000", "1.234,5", "1.500", "5", "10", "100", barra, "1", "1", "1", "", Usu, Emp, imagen))
+        Assert.Equal(New Byte() {1, 2, 3}, CType(Valor("SELECT IMAGEN FROM PRODUCTOS WHERE CODPRODUCTO = @p0", codigo), Byte()))
+        IO.File.Delete(imagen)
         fila = p.DsRecorrerDescripcion(codigo).Rows(0)
         Assert.Equal("LECHE DESCREMADA", fila("DESPRODUCTO"))
         Assert.Equal(2000D, CDec(fila("ULTIMOCOSTO")))
