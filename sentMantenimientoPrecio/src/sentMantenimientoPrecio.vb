@@ -266,7 +266,7 @@ Public Class sentMantenimientoPrecio
                 ser.Cerrar(sqlc)
             End Try
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
     End Function
 
@@ -301,7 +301,7 @@ Public Class sentMantenimientoPrecio
                 ser.Cerrar(sqlc)
             End Try
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
     End Function
 
