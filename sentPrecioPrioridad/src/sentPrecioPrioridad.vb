@@ -29,7 +29,7 @@ Public Class sentPrecioPrioridad
             ' Rows in [orden, ordenanterior) move down one place to free slot orden; e.g. orden 2,
             ' ordenanterior 5 turns 2,3,4 into 3,4,5.
             sql = "UPDATE PRECIOPRIORIDAD SET ORDEN = ORDEN+1 " & _
-                "WHERE ORDEN >= " & orden & " and ORDEN < " & ordenanterior & " "
+                "WHERE ORDEN >= " & orden & " and ORDEN < " & ordenanterior & " AND CODEMPRESA = @CODEMPRESA "
             ' The new key is MAX+1 inside the same batch and transaction; an empty table yields 1.
             sql = sql & " DECLARE @CODIGO AS NUMERIC(18) " & _
                 "SET @CODIGO = (SELECT ISNULL(MAX(CODPRIORIDAD), 0) + 1 FROM PRECIOPRIORIDAD WITH (UPDLOCK, HOLDLOCK)) " & _
@@ -42,6 +42,7 @@ Public Class sentPrecioPrioridad
             ' Nothing is sent as an empty string.
             cmd.Parameters.AddWithValue("@NUMPRIORIDAD", If(codigo, ""))
             cmd.Parameters.AddWithValue("@DESPRIORIDAD", If(descripcion, ""))
+            cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
             cmd.ExecuteNonQuery()
             cmd.Parameters.Clear()
             ' The audit reuses cmd, so it runs inside this transaction and rolls back with it; the
@@ -77,11 +78,11 @@ Public Class sentPrecioPrioridad
                 If ordenanterior < orden Then
                     ' Moving later, e.g. 2 to 5: rows 3,4,5 become 2,3,4.
                     sql = "UPDATE PRECIOPRIORIDAD SET ORDEN = ORDEN - 1 " & _
-                        "WHERE ORDEN > " & ordenanterior & " and ORDEN <= " & orden & " "
+                        "WHERE ORDEN > " & ordenanterior & " and ORDEN <= " & orden & " AND CODEMPRESA = @CODEMPRESA "
                 Else
                     ' Moving earlier, e.g. 5 to 2: rows 2,3,4 become 3,4,5.
                     sql = "UPDATE PRECIOPRIORIDAD SET ORDEN = ORDEN + 1 " & _
-                        "WHERE ORDEN >= " & orden & " and ORDEN < " & ordenanterior & " "
+                        "WHERE ORDEN >= " & orden & " and ORDEN < " & ordenanterior & " AND CODEMPRESA = @CODEMPRESA "
                 End If
             End If
             sql = sql & " UPDATE PRECIOPRIORIDAD SET DESPRIORIDAD = @DESPRIORIDAD, ORDEN = " & orden & ", " & _
@@ -90,6 +91,7 @@ Public Class sentPrecioPrioridad
             cmd.CommandText = sql
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@DESPRIORIDAD", If(descripcion, ""))
+            cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
             cmd.ExecuteNonQuery()
             cmd.Parameters.Clear()
             auditoria.InsertarTabla("Prioridad de Precio", numcodigo, descripcion, 0, 1, 0, codUsuario, codEmpresa, cmd)
@@ -191,10 +193,9 @@ Public Class sentPrecioPrioridad
                 NuevoRegistro = CLng(dr.Item("maximo"))
             Catch ex As Exception
                 NuevoRegistro = 0
-            Finally
-                ser.Cerrar(sqlc)
             End Try
         Finally
+            ser.Cerrar(sqlc)
         End Try
     End Function
 End Class

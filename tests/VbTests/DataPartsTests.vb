@@ -384,12 +384,17 @@ Public Class DataPartsTests
         Assert.True(p.Insertar(numB, "OFERTA", orden + 1, orden + 1, Usu, Emp))
         Dim codA As Long = CLng(Valor("SELECT CODPRIORIDAD FROM PRECIOPRIORIDAD WHERE NUMPRIORIDAD = @p0", numA))
         Dim codB As Long = CLng(Valor("SELECT CODPRIORIDAD FROM PRECIOPRIORIDAD WHERE NUMPRIORIDAD = @p0", numB))
+        Dim numOtra As String = "C" & Unico()
+        Assert.True(p.Insertar(numOtra, "DE OTRA EMPRESA", orden, orden, Usu, Emp + 1))
+        Dim codOtra As Long = CLng(Valor("SELECT CODPRIORIDAD FROM PRECIOPRIORIDAD WHERE NUMPRIORIDAD = @p0", numOtra))
 
-        ' B pasa delante de A: A baja un lugar.
+        ' B pasa delante de A: A baja un lugar; el orden de otra empresa no se toca.
         Assert.True(p.Modificar(codB, numB, "OFERTA ESPECIAL", orden, orden + 1, Usu, Emp))
         Assert.Equal(orden, CLng(p.DsRecorrerDescripcion(codB).Rows(0)("ORDEN")))
         Assert.Equal("OFERTA ESPECIAL", p.DsRecorrerDescripcion(codB).Rows(0)("DESPRIORIDAD"))
         Assert.Equal(orden + 1, CLng(p.DsRecorrerDescripcion(codA).Rows(0)("ORDEN")))
+        Assert.Equal(orden, CLng(p.DsRecorrerDescripcion(codOtra).Rows(0)("ORDEN")))
+        Assert.True(p.Eliminar(codOtra, numOtra, "DE OTRA EMPRESA", orden, orden, Usu, Emp + 1))
 
         Assert.True(p.Eliminar(codB, numB, "OFERTA ESPECIAL", orden, orden, Usu, Emp))
         Assert.True(p.Eliminar(codA, numA, "MAYORISTA", orden + 1, orden + 1, Usu, Emp))
