@@ -440,12 +440,12 @@ Public Class Ajustes
                   "SET @CODSUCURSAL = " & codigo_sucursal & " " & _
                   "SET @CODAJUSTE = " & cod_Ajuste & " " & _
                   "DECLARE CURSOR_DETALLE CURSOR FOR " & _
-                  "SELECT AD.CODPRODUCTO,AD.CANTIDADAJUSTE,A.TIPOAJUSTE " & _
+                  "SELECT AD.CODPRODUCTO,AD.CANTIDADAJUSTE,A.TIPOAJUSTE,A.CODSUCURSAL " & _
                   "FROM AJUSTEDETALLE AD, AJUSTE A " & _
                   "WHERE AD.CODAJUSTE = @CODAJUSTE AND AD.CODAJUSTE = A.CODAJUSTE " & _
                   "OPEN CURSOR_DETALLE " & _
                   "FETCH NEXT FROM CURSOR_DETALLE " & _
-                  "INTO @CODPRODUCTO,@CANTIDAD,@TIPOAJUSTE " & _
+                  "INTO @CODPRODUCTO,@CANTIDAD,@TIPOAJUSTE,@CODSUCURSAL " & _
                   "WHILE @@FETCH_STATUS = 0 " & _
                   "BEGIN " & _
                   "        IF @TIPOAJUSTE = 1 " & _
@@ -459,7 +459,7 @@ Public Class Ajustes
                   "			WHERE CODPRODUCTO = @CODPRODUCTO AND CODSUCURSAL = @CODSUCURSAL" & _
                   "		        END " & _
                   "	FETCH NEXT FROM CURSOR_DETALLE " & _
-                  "	INTO @CODPRODUCTO,@CANTIDAD,@TIPOAJUSTE " & _
+                  "	INTO @CODPRODUCTO,@CANTIDAD,@TIPOAJUSTE,@CODSUCURSAL " & _
                   "END " & _
                   "DEALLOCATE CURSOR_DETALLE "
             cmd.CommandText = sql
@@ -504,9 +504,9 @@ Public Class Ajustes
 
 
                 sql = sql & "INSERT INTO AJUSTEDETALLE(CODPRODUCTO, CODAJUSTE, CANTIDADAJUSTE, " & _
-                                                     "COSTOPROMEDIO, COSTOULTIMO) " & _
+                                                     "COSTOPROMEDIO, COSTOULTIMO, LINEANUMERO) " & _
                         "VALUES (" & CLng(detalles.Rows(indice).Item("Codproducto")) & ", " & cod_Ajuste & ", " & _
-                            "" & cantidad & ", " & costopromedio & ", " & costo & ") " & vbCrLf
+                            "" & cantidad & ", " & costopromedio & ", " & costo & ", " & indice & ") " & vbCrLf
             Next
             ' As on insert, an empty detalles gives empty text, which throws and rolls everything
             ' back.

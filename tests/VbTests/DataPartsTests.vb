@@ -286,6 +286,12 @@ Public Class DataPartsTests
 
         Assert.True(a.Modificar(codigo, Moneda(), Usu, Emp, Suc, Comprobante(), numero, "16/03/2024", "1", "1", concepto, 1, "6000", Detalle(producto, 4D)))
         Assert.Equal(4D, a.ProductoSucursal(producto, Suc))
+        ' Pasado a otra sucursal, el ajuste se deshace en la que tenía guardada.
+        Dim otra As Long = OtraSucursal()
+        Assert.True(a.Modificar(codigo, Moneda(), Usu, Emp, otra, Comprobante(), numero, "16/03/2024", "1", "1", concepto, 1, "6000", Detalle(producto, 4D)))
+        Assert.Equal(0D, a.ProductoSucursal(producto, Suc))
+        Assert.Equal(4D, a.ProductoSucursal(producto, otra))
+        Assert.True(a.Modificar(codigo, Moneda(), Usu, Emp, Suc, Comprobante(), numero, "16/03/2024", "1", "1", concepto, 1, "6000", Detalle(producto, 4D)))
         Assert.Equal(6000D, CDec(Valor("SELECT TOTALCOSTOAJUSTE FROM AJUSTE WHERE CODAJUSTE = @p0", codigo)))
 
         Assert.True(a.Eliminar(codigo, Suc, Detalle(producto, 4D), 1, Emp, Comprobante(), "1", "1", "6000", "16/03/2024", Moneda(), Usu, numero))
