@@ -83,7 +83,7 @@ Public Class ActualizaRed
 
         Procesar(direccionSistema)
 
-        Application.Exit()
+        Me.Invoke(New MethodInvoker(AddressOf Application.Exit))
 
     End Sub
 
@@ -101,10 +101,10 @@ Public Class ActualizaRed
 
                 Try
                     FileCopy(direccionREDCopia, direccionDescarga)
-                    Label1.Text = "Descargando Actualización..."
+                    Me.Invoke(New MethodInvoker(AddressOf MostrarDescarga))
                     System.Threading.Thread.Sleep(5000)              'Retarda acción 5 seg
                     unRar = """" + direccionSistema + "\UnRar"" e -ep -o+ """ + direccionDescarga + """ """ + direccionSistema + """  -x*.jpg"
-                    Shell(unRar, AppWinStyle.Hide)
+                    Shell(unRar, AppWinStyle.Hide, True)
                     System.Threading.Thread.Sleep(2000)
                 Catch ex As Exception
                     MsgBox(ex.Message(), MsgBoxStyle.Exclamation, "Update Error")
@@ -116,10 +116,18 @@ Public Class ActualizaRed
             End Try
 
         Finally
-            Me.Enabled = True
-            Me.Cursor = Cursors.Default
+            Me.Invoke(New MethodInvoker(AddressOf RestaurarFormulario))
         End Try
 
+    End Sub
+
+    Private Sub MostrarDescarga()
+        Label1.Text = "Descargando Actualización..."
+    End Sub
+
+    Private Sub RestaurarFormulario()
+        Me.Enabled = True
+        Me.Cursor = Cursors.Default
     End Sub
 
    
