@@ -115,6 +115,7 @@ Partial Public Class ActualizarSistemas
                 MsgBox("No se pudo realizar la conexión con el Servidor de Internet." + vbCrLf + "Se intentará a travez del servidor de actualizaciones local...Aguarde un momento." _
                      , MsgBoxStyle.Information, "Update")
                 red = ubicacion & "\" & nomSistema
+                ActualizarDesdeRed(direccionRED & nomSistema, red, ubicacion)
                 Exit Sub
             Finally
                 HttpWReq.Abort()
@@ -150,6 +151,7 @@ Partial Public Class ActualizarSistemas
                 'apuntara al servidor de la raiz ya que no tiene internet
                 raiz = direccionRED & nomSistema
                 red = ubicacion & "\" & nomSistema
+                ActualizarDesdeRed(raiz, red, ubicacion)
                 Exit Sub
             Finally
                 HttpWReq.Abort()
@@ -160,6 +162,18 @@ Partial Public Class ActualizarSistemas
             'reactivamos los controles
             Me.Enabled = True
             Me.Cursor = Cursors.Default
+        End Try
+    End Sub
+
+    Private Sub ActualizarDesdeRed(ByVal raiz As String, ByVal red As String, ByVal ubicacion As String)
+        Try
+            System.IO.File.Copy(raiz, red, True)
+            unRar = """" & ubicacion & "\UnRar"" e -ep -o+ """ & red & """ """ & ubicacion & """  -x*.jpg"
+            Shell(unRar, AppWinStyle.Hide)
+            MsgBox("Descarga completada...", MsgBoxStyle.Information, "Update red")
+            controlUp = True
+        Catch exRed As Exception
+            controlUp = False
         End Try
     End Sub
 
