@@ -744,7 +744,7 @@ Public Class Usuarios
             ' The current user's own code is excluded from the search, so keeping the same
             ' name on an update is not reported as a duplicate.
             Valor = funcion.Descripcion_Tabla("DESUSUARIO", "USUARIO", "CODUSUARIO <> " & txtDesUsuario.Tag & " AND DESUSUARIO", txtDesUsuario.Text.Trim, EmpCodigo)
-            If Valor <> "0" Then
+            If Valor <> "0" AndAlso Valor <> "" Then
                 Mensaje("Usuario ya existe")
                 txtDesUsuario.Text = "" : txtDesUsuario.Focus() : Exit Sub
             End If
