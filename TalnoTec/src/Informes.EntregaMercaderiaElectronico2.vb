@@ -400,8 +400,8 @@ Partial Public Class Informes
                 ' above, so the values from here are the ones the layout receives. CLng requires
                 ' codremision to be numeric text.
                 row("Campo38") = funcion.ExecuteScalar("SELECT ISNULL(RTRIM(DESSUCURSAL),'') FROM SUCURSAL WHERE CODSUCURSAL IN (SELECT CODSUCURSAL FROM REMISION WHERE CODREMISION = " & CLng(codremision) & ")")
-                row("Campo39") = funcion.ExecuteScalar("SELECT ISNULL(RTRIM(DIRECCION),'') FROM SUCURSAL WHERE CODSUCURSAL IN (SELECT CODSUCURSAL FROM REMISION WHERE CODREMISION = " & CLng(codremision) & ")")
-                row("Campo40") = funcion.ExecuteScalar("SELECT ISNULL(RTRIM(TELEFONO),'') FROM SUCURSAL WHERE CODSUCURSAL IN (SELECT CODSUCURSAL FROM REMISION WHERE CODREMISION = " & CLng(codremision) & ")")
+                row("Campo40") = funcion.ExecuteScalar("SELECT ISNULL(RTRIM(DIRECCION),'') FROM SUCURSAL WHERE CODSUCURSAL IN (SELECT CODSUCURSAL FROM REMISION WHERE CODREMISION = " & CLng(codremision) & ")")
+                row("Campo39") = funcion.ExecuteScalar("SELECT ISNULL(RTRIM(TELEFONO),'') FROM SUCURSAL WHERE CODSUCURSAL IN (SELECT CODSUCURSAL FROM REMISION WHERE CODREMISION = " & CLng(codremision) & ")")
                 ' GRUPO is the constant 1 in every header query.
                 row("numero2") = dar("GRUPO")
                 ds.Tables("Cabecera").Rows.Add(row)
