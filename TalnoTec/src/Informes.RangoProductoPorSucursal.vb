@@ -183,11 +183,11 @@ Partial Public Class Informes
                     End If
                 Else
                     If tipocosto = 1 Then
-                        row("Numero2") = Math.Round((dr("COSTOPROMEDIOINFORME") / cotizacion), canDecimales)
-                        row("Numero3") = Math.Round((dr("TOTALCOSTOPROMEDIOINFORME") / cotizacion), canDecimales)
+                        row("Numero2") = If(IsDBNull(dr("COSTOPROMEDIOINFORME")), CObj(DBNull.Value), Math.Round((dr("COSTOPROMEDIOINFORME") / cotizacion), canDecimales))
+                        row("Numero3") = If(IsDBNull(dr("TOTALCOSTOPROMEDIOINFORME")), CObj(DBNull.Value), Math.Round((dr("TOTALCOSTOPROMEDIOINFORME") / cotizacion), canDecimales))
                     Else
-                        row("Numero2") = Math.Round((dr("ULTIMOCOSTOINFORME") / cotizacion), canDecimales)
-                        row("Numero3") = Math.Round((dr("TOTALULTIMOCOSTOINFORME") / cotizacion), canDecimales)
+                        row("Numero2") = If(IsDBNull(dr("ULTIMOCOSTOINFORME")), CObj(DBNull.Value), Math.Round((dr("ULTIMOCOSTOINFORME") / cotizacion), canDecimales))
+                        row("Numero3") = If(IsDBNull(dr("TOTALULTIMOCOSTOINFORME")), CObj(DBNull.Value), Math.Round((dr("TOTALULTIMOCOSTOINFORME") / cotizacion), canDecimales))
                     End If
                 End If
                 ds.Tables("Detalle").Rows.Add(row)
