@@ -61,7 +61,7 @@ Partial Public Class Informes
             " INNER JOIN ZONA Z ON CL.CODZONA = Z.CODZONA " & _
             " INNER JOIN PRODUCTOS P ON VD.CODPRODUCTO = P.CODPRODUCTO " & _
             " WHERE V.CODEMPRESA = " & Me.empCodigo & " AND V.ESTADO = 0 " & condiciones & _
-            "  ORDER BY NUMSUCURSAL, FECHAVENTA, NUMTIPOCOMPRO,NUMERO, CODIGO "
+            "  ORDER BY NUMSUCURSAL, V.FECHAVENTA, NUMTIPOCOMPRO,NUMERO, CODIGO "
         Try
             ds.ReadXml(Me.direccion)
             ser.Abrir(sqlc)

@@ -157,7 +157,7 @@ Public Function infResumenPresupuestoCliente(ByVal codMoneda As Long, ByVal mone
             " INNER JOIN PRODUCTOS P ON DD.CODPRODUCTO = P.CODPRODUCTO " & _
             " INNER JOIN COMPRAS C ON D.CODCOMPRA = C.CODCOMPRA " & _
             " WHERE D.CODEMPRESA =  " & empCodigo & "  " & condiciones & " " & _
-            " ORDER BY NUMSUCURSAL, FECHADEVOLUCION, NUMTIPOCOMPRO, NUMERO, LINEANUMERO "
+            " ORDER BY NUMSUCURSAL, D.FECHADEVOLUCION, NUMTIPOCOMPRO, NUMERO, LINEANUMERO "
         Try
             ds.ReadXml(direccion)
             ser.Abrir(sqlc)
