@@ -149,7 +149,7 @@ Partial Public Class Informes
                 " INNER JOIN PROVEEDOR PRO ON C.CODPROVEEDOR = PRO.CODPROVEEDOR " & _
                 " INNER JOIN PRODUCTOS P ON CD.CODPRODUCTO = P.CODPRODUCTO " & _
                 " WHERE P.CODEMPRESA = " & empCodigo & " " & condiciones & _
-                " ORDER BY CAST(C.FECHACOMPRA AS DATETIME), NUMTIPOCOMPROORDEN, NROCOMPROBANTE, P.CODIGOBARRA "
+                " ORDER BY CAST(C.FECHACOMPRA AS DATETIME), NUMTIPOCOMPROORDEN, NROCOMPROBANTEORDEN, P.CODIGOBARRA "
         Try
             ds.ReadXml(direccion)
             ser.Abrir(sqlc)
