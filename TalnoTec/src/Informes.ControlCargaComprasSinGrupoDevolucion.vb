@@ -155,7 +155,7 @@ Partial Public Class Informes
             MsgBox(ex.ToString)
             ds.Clear()
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
         Return ds
     End Function
@@ -282,7 +282,7 @@ Partial Public Class Informes
             MsgBox(ex.ToString)
             ds.Clear()
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
         Return ds
     End Function

@@ -238,6 +238,8 @@ Partial Public Class Informes
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
+            ser.Cerrar(Me.sqlc)
+            ser.Cerrar(sqlc2)
         End Try
         Return Me.ds
     End Function

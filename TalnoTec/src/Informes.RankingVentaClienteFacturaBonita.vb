@@ -89,7 +89,7 @@ Partial Public Class Informes
                 MsgBox(ex.ToString)
             End Try
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
 
         Return ds

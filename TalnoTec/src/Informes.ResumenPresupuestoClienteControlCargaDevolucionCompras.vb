@@ -124,7 +124,7 @@ Public Function infResumenPresupuestoCliente(ByVal codMoneda As Long, ByVal mone
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
         Return ds
     End Function
@@ -231,7 +231,7 @@ Public Function infResumenPresupuestoCliente(ByVal codMoneda As Long, ByVal mone
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
         Return ds
     End Function

@@ -372,6 +372,7 @@ Partial Public Class Informes
             End Try
         Finally
             cmd.Parameters.Clear()
+            ser.Cerrar(sqlc)
         End Try
         Return ds
 
