@@ -235,9 +235,9 @@ Partial Public Class Informes
                             row("Campo4") = "XXX"
                         End If
 
-                        ' FECHAVENTA arrives as a dd/mm/yyyy string (style 103). This implicit
-                        ' conversion to Date depends on the current culture reading the day first.
-                        Dim fecha As Date = table.Rows(J)("FECHAVENTA")
+                        ' FECHAVENTA arrives as a dd/mm/yyyy string (style 103). It is parsed with that exact
+                        ' pattern.
+                        Dim fecha As Date = Date.ParseExact(table.Rows(J)("FECHAVENTA"), "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                         row("Campo5") = fecha.Day & " DE " & textomes(fecha.Month).ToUpper & " DE " & fecha.Year
                         row("Campo6") = table.Rows(J)("CLIENTE")
                         ' When RUC is empty, the identity number is printed in its place.
@@ -341,7 +341,7 @@ Partial Public Class Informes
                         row("Campo4") = "XXX"
                     End If
 
-                    Dim fecha As Date = table.Rows(0)("FECHAVENTA")
+                    Dim fecha As Date = Date.ParseExact(table.Rows(0)("FECHAVENTA"), "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                     row("Campo5") = fecha.Day & " DE " & textomes(fecha.Month).ToUpper & " DE " & fecha.Year
                     row("Campo6") = table.Rows(0)("CLIENTE")
                     If table.Rows(0)("RUC") = "" Then

@@ -101,7 +101,7 @@ Partial Public Class Informes
                             row("Campo3") = ""
                             row("Campo4") = "XXX"
                         End If
-                        Dim fecha As Date = dtCabecera.Rows(i)("FECHAVENTA")
+                        Dim fecha As Date = Date.ParseExact(dtCabecera.Rows(i)("FECHAVENTA"), "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                         row("Campo5") = fecha.Day & " DE " & textomes(fecha.Month).ToUpper & " DE " & fecha.Year
                         row("Campo6") = dtCabecera.Rows(i)("CLIENTE")
                         If dtCabecera.Rows(i)("RUC") = "" Then
@@ -217,7 +217,7 @@ Partial Public Class Informes
                         row("Campo3") = ""
                         row("Campo4") = "XXX"
                     End If
-                    Dim fecha As Date = dtCabecera.Rows(0)("FECHAVENTA")
+                    Dim fecha As Date = Date.ParseExact(dtCabecera.Rows(0)("FECHAVENTA"), "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                     row("Campo5") = fecha.Day & " DE " & textomes(fecha.Month).ToUpper & " DE " & fecha.Year
                     row("Campo6") = dtCabecera.Rows(0)("CLIENTE")
                     If dtCabecera.Rows(0)("RUC") = "" Then
