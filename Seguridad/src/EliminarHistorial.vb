@@ -456,6 +456,7 @@ Public Class EliminarHistorial
                 End If
             End If
         End If
+        msg.Dispose()
     End Sub
 
 #End Region

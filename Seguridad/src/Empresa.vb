@@ -278,6 +278,7 @@ Public Class Empresa
 					Mensaje("Registro no fue Eliminado")
 				End If
 			End If
+			frm.Dispose()
 		End If
 		cmdNuevo.Focus()
 	End Sub

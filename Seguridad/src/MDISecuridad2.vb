@@ -318,6 +318,7 @@ Public Class MDISecuridad2
         Else
             MsgBox("Sólo puede ingresar el Administrador del Sistema", vbCritical, "Seguridad")
         End If
+        Formulario.Dispose()
 
     End Sub
 

@@ -173,6 +173,7 @@ Public Class MDISeguridad
             Dim VerAcerca As New AcercaDe
             VerAcerca.Icon = Me.Icon
             VerAcerca.ShowDialog()
+            VerAcerca.Dispose()
         Else
             MsgBox("Sólo puede ingresar el Administrador del Sistema", MsgBoxStyle.Critical, "Seguridad")
         End If

@@ -351,6 +351,7 @@ Public Class Sucursal
 					Mensaje("Registro no fue Eliminado")
 				End If
 			End If
+			frm.Dispose()
 		End If
 		cmdNuevo.Focus()
 	End Sub

@@ -465,6 +465,7 @@ Public Class Usuarios
                 End If
 
             End If
+            frmMen.Dispose()
         End If
         cmdNuevo.Focus()
 

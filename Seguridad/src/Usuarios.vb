@@ -329,6 +329,7 @@ Public Class Usuarios
                     Mensaje("Registro no fue Eliminado")
                 End If
             End If
+            msgResult.Dispose()
         End If
         cmdNuevo.Focus()
     End Sub

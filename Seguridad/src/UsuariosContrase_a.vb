@@ -324,6 +324,7 @@ Public Class UsuariosContraseña
             End If
 
         End If
+        FRMS.Dispose()
     End Sub
 
     Private Sub Primero()
