@@ -182,6 +182,7 @@ Public Class Empresa
 		CargarDatos = True
 		If cmdGrabar.Text = "&Grabar Mod." Then
 			cmdGrabar.Text = "&Grabar"
+			Call Mostrar(CLng(Val(txtCodEmpresa.Tag)))
 		Else
 			Call Limpiar()
 			Call VerificarDatos()
