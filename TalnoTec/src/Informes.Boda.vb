@@ -345,8 +345,9 @@ Partial Public Class Informes
             Next
 
         Catch ex As Exception
-            ' Errors are shown in a message box, and the partly filled DataSet is still returned.
+            ' Errors are shown in a message box, and the DataSet is returned empty.
             MsgBox(ex.ToString)
+            ds.Clear()
 
         Finally
             ser.Cerrar(sqlc)

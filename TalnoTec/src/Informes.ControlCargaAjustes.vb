@@ -121,6 +121,7 @@ Partial Public Class Informes
                     End With
                 Catch ex As SqlException
                     MsgBox(ex.ToString)
+                    ds.Clear()
                 Finally
                     ser.Cerrar(sqlc)
                 End Try
@@ -128,6 +129,7 @@ Partial Public Class Informes
             End With
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
 
         End Try

@@ -138,11 +138,13 @@ Partial Public Class Informes
                     ds.Tables("Cabecera").Rows.Add(row)
                 Catch ex As SqlClient.SqlException
                     MsgBox(ex.ToString)
+                    ds.Clear()
                 Finally
                     ser.Cerrar(sqlc)
                 End Try
             Catch ex As Exception
                 MsgBox(ex.ToString)
+                ds.Clear()
             End Try
         Finally
         End Try

@@ -86,12 +86,14 @@ Partial Public Class Informes
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 ser.Cerrar(sqlc)
 
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
 
         Finally
 
@@ -195,11 +197,13 @@ Partial Public Class Informes
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 ser.Cerrar(sqlc)
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
         End Try
         Return ds

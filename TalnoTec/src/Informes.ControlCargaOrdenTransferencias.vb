@@ -90,12 +90,14 @@ Partial Public Class Informes
 
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 ser.Cerrar(sqlc)
             End Try
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
 
         Finally
 
@@ -227,6 +229,7 @@ Partial Public Class Informes
             Catch ex As SqlException
 
                 MsgBox(ex.ToString)
+                ds.Clear()
 
             Finally
 
@@ -237,6 +240,7 @@ Partial Public Class Informes
         Catch ex As Exception
 
             MsgBox(ex.ToString)
+            ds.Clear()
 
         Finally
 

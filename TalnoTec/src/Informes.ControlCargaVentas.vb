@@ -124,12 +124,14 @@ Partial Public Class Informes
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
                 Return ds
             Finally
                 ser.Cerrar(sqlc)
             End Try
         Catch w As Exception
             MsgBox(w.ToString)
+            ds.Clear()
             Return ds
         Finally
 

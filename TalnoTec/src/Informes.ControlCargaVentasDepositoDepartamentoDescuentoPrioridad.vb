@@ -139,6 +139,7 @@ Partial Public Class Informes
                                 End If
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
+                                Me.ds.Clear()
                             Finally
                                 If dr2 IsNot Nothing Then dr2.Close()
                             End Try
@@ -168,6 +169,7 @@ Partial Public Class Informes
                                 End If
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
+                                Me.ds.Clear()
                             Finally
                                 If dr2 IsNot Nothing Then dr2.Close()
                             End Try
@@ -195,6 +197,7 @@ Partial Public Class Informes
                                 End If
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
+                                Me.ds.Clear()
                             Finally
                                 If dr2 IsNot Nothing Then dr2.Close()
                             End Try
@@ -232,11 +235,13 @@ Partial Public Class Informes
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                Me.ds.Clear()
             Finally
                 ser.Cerrar(Me.sqlc)
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             ser.Cerrar(Me.sqlc)
             ser.Cerrar(sqlc2)
@@ -273,6 +278,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try
@@ -315,6 +321,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try
@@ -351,6 +358,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try

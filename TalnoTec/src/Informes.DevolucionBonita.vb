@@ -231,8 +231,9 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
 
         Catch ex As Exception
-            ' Errors only show a message box. The dataset is still returned, possibly half filled.
+            ' Errors show a message box, and the dataset is returned empty.
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)

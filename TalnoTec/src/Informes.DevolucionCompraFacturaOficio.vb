@@ -109,6 +109,7 @@ Partial Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
@@ -482,7 +483,7 @@ Partial Public Class Informes
                 row("Numero12") = totaliva
 
                 ' With no detail rows, Rows(0) raises an error. The Catch shows it and the DataSet
-                ' is returned with whatever rows were added so far.
+                ' is returned empty.
                 Dim monedadescripcion As String = table.Rows(0)("DESMONEDA")
                 ' Amount in words comes from the rounded grand total, prefixed with the currency
                 ' description.
@@ -494,6 +495,7 @@ Partial Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -128,6 +128,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(Me.sqlc)
         End Try
@@ -274,6 +275,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(Me.sqlc)
         End Try
@@ -313,6 +315,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(Me.sqlc)
         End Try

@@ -277,11 +277,11 @@ ORDER BY lineanumero "
 
             Catch ex As Exception
                 MsgBox(ex.ToString)
+                ds.Clear()
 
             Finally
                 ' This runs even after an error, so the reader and connection are always released.
-                ' The error is only shown in a message box, and the partly filled DataSet is still
-                ' returned.
+                ' The error is shown in a message box, and the DataSet is returned empty.
                 dar.Close()
                 dar.Close()
                 ser.Cerrar(cnn)

@@ -117,12 +117,14 @@ Partial Public Class Informes
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As Exception
                 MsgBox("Error" & vbCrLf & ex.Message)
+                ds.Clear()
             Finally
                 dr.Close()
                 ser.Cerrar(sqlc)
             End Try
         Catch ex As Exception
             MsgBox("Error" & vbCrLf & ex.Message)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -221,6 +223,7 @@ Partial Public Class Informes
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As Exception
                 MsgBox("Error" & vbCrLf & ex.Message)
+                ds.Clear()
             Finally
                 dr.Close()
                 sqlc.Close()
@@ -228,6 +231,7 @@ Partial Public Class Informes
             End Try
         Catch ex As Exception
             MsgBox("Error" & vbCrLf & ex.Message)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

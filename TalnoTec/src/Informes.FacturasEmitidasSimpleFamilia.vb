@@ -103,11 +103,13 @@ Partial Public Class Informes
 
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 ser.Cerrar(sqlc)
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -150,6 +152,7 @@ Partial Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

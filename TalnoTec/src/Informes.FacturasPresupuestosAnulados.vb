@@ -96,6 +96,7 @@ Partial Public Class Informes
 
             Catch ex As Exception ' Para capturar error interno
                 MsgBox("Error" & vbCrLf & ex.Message)
+                ds.Clear()
             Finally
                 dr.Close()
                 sqlc.Close()
@@ -104,6 +105,7 @@ Partial Public Class Informes
 
         Catch ex As Exception ' Para capturar error externo
             MsgBox("Error" & vbCrLf & ex.Message)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -194,6 +196,7 @@ Partial Public Class Informes
 
             Catch ex As Exception ' Para capturar error interno
                 MsgBox("Error" & vbCrLf & ex.Message)
+                ds.Clear()
             Finally
                 dr.Close()
                 sqlc.Close()
@@ -202,6 +205,7 @@ Partial Public Class Informes
 
         Catch ex As Exception ' Para capturar error externo
             MsgBox("Error" & vbCrLf & ex.Message)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

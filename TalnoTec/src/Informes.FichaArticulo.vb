@@ -223,6 +223,7 @@ Partial Public Class Informes
                         Loop
                     Catch ex As Exception
                         MsgBox(ex.Message)
+                        ds.Clear()
                     Finally
                         dr1.Close()
                     End Try
@@ -566,6 +567,7 @@ Partial Public Class Informes
 
         Catch ex As SqlException
             MsgBox(ex.Message)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
             ser.Cerrar(sqlc1)

@@ -52,6 +52,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             cmd.Parameters.Clear()
             ser.Cerrar(sqlc)
@@ -117,6 +118,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             cmd.Parameters.Clear()
             ser.Cerrar(sqlc)

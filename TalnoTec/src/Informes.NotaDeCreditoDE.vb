@@ -301,8 +301,9 @@ WHERE S.CODSUCURSAL = " & NumSuc
 
 
             Catch ex As Exception
-                ' After an error, the rows added so far stay in the dataset and are returned.
+                ' After an error, the rows added so far are cleared and the dataset is returned empty.
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 dar.Close()
                 ' The connection opened before the outer Try is closed here, or in the outer Finally if an error comes first.

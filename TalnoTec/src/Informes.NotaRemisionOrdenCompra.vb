@@ -133,6 +133,7 @@ Partial Public Class Informes
 
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
+                                ds.Clear()
                             Finally
                                 If DR1 IsNot Nothing Then DR1.Close()
 
@@ -170,6 +171,7 @@ Partial Public Class Informes
 
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
+                                ds.Clear()
                             Finally
                                 If DR1 IsNot Nothing Then DR1.Close()
 
@@ -199,6 +201,7 @@ Partial Public Class Informes
                                 row.Item("Campo1") = series
                             Catch ex As Exception
                                 MsgBox(ex.ToString)
+                                ds.Clear()
                             Finally
                                 If DR1 IsNot Nothing Then DR1.Close()
                             End Try
@@ -344,15 +347,16 @@ Partial Public Class Informes
                 Loop
 
             Catch ex As Exception
-                ' After an error the message is shown, and the rows added so far are still
-                ' returned.
+                ' After an error the message is shown, and the rows added so far are cleared.
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 dr.Close()
             End Try
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ' Runs whether or not the query or the read failed.
             ser.Cerrar(sqlc)

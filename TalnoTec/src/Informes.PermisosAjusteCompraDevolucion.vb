@@ -76,6 +76,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -116,6 +117,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -184,6 +186,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -248,6 +251,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -338,6 +342,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
@@ -411,6 +416,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)

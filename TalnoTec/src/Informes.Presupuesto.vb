@@ -223,6 +223,7 @@ Partial Public Class Informes
             Next
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

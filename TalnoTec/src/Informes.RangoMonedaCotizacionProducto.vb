@@ -53,6 +53,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -193,6 +194,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -81,12 +81,14 @@ Partial Public Class Informes
                     
                 Catch ex As SqlException
                     MsgBox(ex.ToString)
+                    ds.Clear()
                 Finally
                     ser.Cerrar(sqlc)
                 End Try
 
             Catch ex As Exception
                 MsgBox(ex.ToString)
+                ds.Clear()
             End Try
         Finally
             ser.Cerrar(sqlc)
@@ -408,6 +410,7 @@ Partial Public Class Informes
                 Next
             Catch ex As Exception
                 MsgBox(ex.ToString)
+                ds.Clear()
             End Try
         Finally
             ser.Cerrar(sqlc)

@@ -75,6 +75,7 @@ Partial Public Class Informes
 
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
 
                 ser.Cerrar(sqlc)
@@ -84,6 +85,7 @@ Partial Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -163,6 +165,7 @@ Partial Public Class Informes
 
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
 
                 ser.Cerrar(sqlc)
@@ -172,6 +175,7 @@ Partial Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -241,6 +245,7 @@ Partial Public Class Informes
 
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
 
                 ser.Cerrar(sqlc)
@@ -250,6 +255,7 @@ Partial Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -376,6 +382,7 @@ Partial Public Class Informes
 
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
 
                 ser.Cerrar(sqlc)
@@ -385,6 +392,7 @@ Partial Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -163,6 +163,7 @@ LEFT OUTER JOIN PRESUPUESTOVENTAS PV on VE.CODPRESUPUESTO=PV.CODPRESUPUESTO
             End While
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ' A SqlConnection allows only one open reader by default, so this reader must be
             ' closed before the detail query reuses cnn.
@@ -205,11 +206,12 @@ LEFT OUTER JOIN PRESUPUESTOVENTAS PV on VE.CODPRESUPUESTO=PV.CODPRESUPUESTO
                 da.SelectCommand.Parameters.AddWithValue("@NumRemision", If(NumRemision, ""))
                 da.SelectCommand.Parameters.AddWithValue("@fechaRemision", If(fechaRemision, ""))
                 da.SelectCommand.Parameters.AddWithValue("@num_comprobante", If(num_comprobante, ""))
-                ' If Fill fails, dt stays empty and no detail rows are added, but the header rows
-                ' remain.
+                ' If Fill fails, dt stays empty, no detail rows are added and the header rows are
+                ' cleared.
                 da.Fill(dt)
             Catch ex As Exception
                 MsgBox(ex.ToString())
+                ds.Clear()
             End Try
 
 
@@ -229,6 +231,7 @@ LEFT OUTER JOIN PRESUPUESTOVENTAS PV on VE.CODPRESUPUESTO=PV.CODPRESUPUESTO
                 Next
             Catch ex As Exception
                 MsgBox(ex.ToString())
+                ds.Clear()
             Finally
                 dt.Dispose()
                 If dar IsNot Nothing Then dar.Close()
@@ -240,8 +243,8 @@ LEFT OUTER JOIN PRESUPUESTOVENTAS PV on VE.CODPRESUPUESTO=PV.CODPRESUPUESTO
         Finally
 
         End Try
-        ' The dataset is returned even after a failed query, with whatever rows were filled.
-        ' Errors surface only through the message boxes.
+        ' The dataset is returned even after a failed query, emptied by the Catch that showed
+        ' the error.
         Return ds
     End Function
     ''' <summary>
@@ -340,6 +343,7 @@ LEFT JOIN TIPOCOMPROBANTE TCF ON T.CODCOMPROBANTE = TCF.CODCOMPROBANTE
             End While
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             If dar IsNot Nothing Then dar.Close()
         End Try
@@ -372,6 +376,7 @@ And RE.NUMREMISION = @NumRemision AND RE.CODCOMPROBANTE =@num_comprobante And RE
                 da.Fill(dt)
             Catch ex As Exception
                 MsgBox(ex.ToString())
+                ds.Clear()
             End Try
 
 
@@ -389,6 +394,7 @@ And RE.NUMREMISION = @NumRemision AND RE.CODCOMPROBANTE =@num_comprobante And RE
                 Next
             Catch ex As Exception
                 MsgBox(ex.ToString())
+                ds.Clear()
             Finally
                 dt.Dispose()
                 If dar IsNot Nothing Then dar.Close()

@@ -193,6 +193,7 @@ Partial Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)

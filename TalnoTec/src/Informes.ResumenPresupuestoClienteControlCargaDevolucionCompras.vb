@@ -118,11 +118,13 @@ Public Function infResumenPresupuestoCliente(ByVal codMoneda As Long, ByVal mone
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 ser.Cerrar(sqlc)
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -225,11 +227,13 @@ Public Function infResumenPresupuestoCliente(ByVal codMoneda As Long, ByVal mone
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As SqlException
                 MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 ser.Cerrar(sqlc)
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

@@ -113,6 +113,7 @@ Partial Public Class Informes
 
         Catch ex As System.Exception
             MsgBox(ex.ToString())
+            ds.Clear()
 
         Finally
             ser.Cerrar(sqlc)
@@ -187,6 +188,7 @@ Partial Public Class Informes
 
         Catch ex As System.Exception
             MsgBox(ex.ToString())
+            dsEtiqueta.Clear()
         Finally
             cnn.Close()
         End Try
@@ -232,6 +234,7 @@ Partial Public Class Informes
 
         Catch ex As System.Exception
             MsgBox(ex.ToString())
+            dsEtiqueta.Clear()
         Finally
             cnn.Close()
         End Try

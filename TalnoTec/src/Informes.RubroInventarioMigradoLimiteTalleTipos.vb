@@ -68,9 +68,9 @@ Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
 
         Catch ex As Exception
-            ' Errors are only shown in a message box, and ds is still returned with whatever rows
-            ' were added before the failure.
+            ' Errors are shown in a message box, and ds is returned empty.
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ' Finally closes the connection whether or not the read succeeded.
             ser.Cerrar(sqlc)
@@ -113,6 +113,7 @@ Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ' The reader is closed here before the connection.
             If dr IsNot Nothing Then dr.Close()
@@ -161,6 +162,7 @@ Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -204,6 +206,7 @@ Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -244,6 +247,7 @@ Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -336,6 +340,7 @@ Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -373,6 +378,7 @@ Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -413,6 +419,7 @@ Public Class Informes
 
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

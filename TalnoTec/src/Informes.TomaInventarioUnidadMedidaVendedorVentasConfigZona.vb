@@ -209,6 +209,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -330,6 +331,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -365,6 +367,7 @@ Partial Public Class Informes
             ds.Tables("Cabecera").Rows.Add(row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ds.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try

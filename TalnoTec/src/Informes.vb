@@ -93,6 +93,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(Me.row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try
@@ -145,6 +146,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(Me.row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try
@@ -206,6 +208,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(Me.row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try
@@ -264,6 +267,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(Me.row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try
@@ -321,6 +325,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(Me.row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try
@@ -394,6 +399,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(Me.row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try
@@ -463,6 +469,7 @@ Partial Public Class Informes
             Me.ds.Tables("Cabecera").Rows.Add(Me.row)
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Me.ds.Clear()
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try

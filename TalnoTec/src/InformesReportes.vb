@@ -4,7 +4,7 @@ Partial Public Class Informes
 
     ''' <summary>
     ''' Fills the "Cabecera" and "Detalle" tables of the dataset loaded from direccion for one sale.
-    ''' Errors are reported or swallowed, and whatever was filled is still returned.
+    ''' A reported error returns the dataset empty; a swallowed one returns whatever was filled.
     ''' </summary>
     Function ImpfacturaautoimpresorDEAsync(ByVal codventa As Long, ByVal candecimales As Integer, ByVal presupuestos As String, ByVal detalle As Boolean, ByVal veces As Integer, ByVal qr As String, ByVal cdc As String) As DataSet
 
@@ -16,6 +16,7 @@ Partial Public Class Informes
             ds.ReadXml(direccion)
         Catch ex As Exception
             MsgBox("Error al leer el DsBalance")
+            ds.Clear()
         End Try
 
         ser = New BD.ABD
@@ -275,6 +276,7 @@ WHERE FC.CODINGRESO = ", codIngreso) & ""
             Catch ex As Exception
 
                 MsgBox(ex.ToString)
+                ds.Clear()
 
             Finally
                 ' Runs even if a detail row fails, so the reader and the connection are always
