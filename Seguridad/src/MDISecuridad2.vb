@@ -97,12 +97,13 @@ Public Class MDISecuridad2
         End If
     End Sub
 
-    ''' <summary>
-    ''' No level check here, so any user can open Sistemas.
-    ''' </summary>
     Private Sub ToolStripMenuItem6_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem6.Click
-        Dim Formulario As New SISTEMAS
-        AbreForm(Formulario)
+        If Principal.UsuNivel = 1 Then
+            Dim Formulario As New SISTEMAS
+            AbreForm(Formulario)
+        Else
+            MsgBox("Sólo puede ingresar el Administrador del Sistema", vbCritical, "Seguridad")
+        End If
     End Sub
 
     Private Sub ToolStripMenuItem8_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem8.Click

@@ -422,8 +422,8 @@ Public Class MDISeguridad
     End Sub
 
     ''' <summary>
-    ''' This handler and MenuItem41 are the only ones with no UsuNivel check, so every user level
-    ''' can open these two forms.
+    ''' This handler is the only one with no UsuNivel check, so every user level can open the
+    ''' password change.
     ''' </summary>
     Private Sub MenuItem40_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem40.Click
         Dim Cont As New UsuariosContraseña
@@ -431,8 +431,12 @@ Public Class MDISeguridad
     End Sub
 
     Private Sub MenuItem41_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem41.Click
-        Dim Sist As New SISTEMAS
-        Call AbreForm(Sist)
+        If UsuNivel = 1 Then
+            Dim Sist As New SISTEMAS
+            Call AbreForm(Sist)
+        Else
+            MsgBox("Sólo puede ingresar el Administrador del Sistema", MsgBoxStyle.Critical, "Seguridad")
+        End If
     End Sub
 
 End Class

@@ -220,6 +220,8 @@ Public Class SeguridadTests
         Assert.True(usuarios.Insertar(nombre, "vieja", 3, "1", 1, "", "False", "", "", "1"))
         Entrar(nombre, "vieja")
         Assert.Equal(3, Principal.UsuNivel)
+        ' Sistemas, like the other administration screens, is for the administrator alone.
+        Assert.Equal({"Sólo puede ingresar el Administrador del Sistema"}, ConDialogos(Sub() Opcion(mdi, "Archivos", "Sistemas").PerformClick()))
         Dim f As Form = Abrir("Archivos", "Cambio de Contraseña")
         Assert.Equal(nombre, Ctl(Of TextBox)(f, "TextBox1").Text)
         ' The boxes check the passwords as the focus leaves them (message boxes, answered here).
