@@ -148,7 +148,7 @@ Partial Public Class Informes
              & "I.COHEFICIENTE, " _
              & "RTRIM(CL.NUMCLIENTE) AS NUMCLIENTE," _
              & " RTRIM(CL.APELLIDO) + ' ' + RTRIM(CL.NOMBRE) AS CLIENTE, " _
-             & "RTRIM(CL.RUC) AS RUC," _
+             & "ISNULL(RTRIM(CL.RUC),'') AS RUC," _
              & " RTRIM(CL.NUMCEDULA) AS NUMCEDULA," _
              & " RTRIM(CL.DIRECCION) AS DIRECCION, " _
              & "RTRIM(VEN.DESVENDEDOR) AS DESVENDEDOR, " _

@@ -231,6 +231,21 @@ Public Class InformesTests
     End Sub
 
     <Fact>
+    Public Sub TicketDeVentaDeUnClienteSinRuc()
+        Maestros()
+        Ejecutar("UPDATE PRODUCTOS SET CODLINEA = @p0 WHERE CODEMPRESA = @p0", k)
+        Fila("CLIENTES", "CODCLIENTE", k + 1, "NUMCLIENTE", "11", "NOMBRE", "ANA", "APELLIDO", "GOMEZ", "CODZONA", k, "CODEMPRESA", k)
+        Fila("VENTAS", "CODVENTA", k, "NUMVENTATIMBRADO", "001-001-0000011", "FECHAVENTA", dia, "TOTALDESCUENTO", 0,
+             "CODCLIENTE", k + 1, "CODSUCURSAL", k, "CODEMPRESA", k)
+        Fila("VENTASDETALLE", "CODVENTA", k, "LINEANUMERO", 1, "CODPRODUCTO", k, "CANTIDADVENTA", 2, "PRECIOVENTABRUTO", 15000, "IVA", 10)
+        ' Sin RUC ni cédula el ticket se arma igual; la impresora no está, así que no se imprime.
+        SinAvisos(Function()
+                      informe.ImprimirTicket("TICKET", k, k, 50000, "CAJA", 0, 0, 0, 0, 0)
+                      Return Nothing
+                  End Function)
+    End Sub
+
+    <Fact>
     Public Sub FacturaOficioConSusTotalesIvaYMontoEnLetras()
         Maestros()
         Fila("VENTAS", "CODVENTA", k, "NUMVENTA", "001-001-0000009", "FECHAVENTA", dia, "MODALIDADPAGO", 0, "TIPOVENTA", 1, "COTIZACION1", 1,
