@@ -229,7 +229,9 @@ Partial Public Class Informes
 
                 ds.Tables("Cabecera").Rows.Add(row)
 
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 ' The reader is closed before its connection.
                 dr.Close()

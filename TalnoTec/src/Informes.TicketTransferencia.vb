@@ -282,8 +282,8 @@ Partial Public Class Informes
 
     ''' <summary>
     ''' Fills the Detalle and Cabecera tables with one transfer of the current company. Errors from
-    ''' ReadXml or from opening the connection propagate, while errors during reading are swallowed
-    ''' and the partly filled DataSet is returned.
+    ''' ReadXml or from opening the connection propagate, while an error during reading is shown and
+    ''' the DataSet is returned empty.
     ''' </summary>
     Public Function ImpTransferencia(ByVal codtransferencia As Long, canDecimales As Integer) As DataSet
         ds.Clear()
@@ -365,7 +365,8 @@ Partial Public Class Informes
                 row.Item("Campo2") = observacion
                 ds.Tables("Cabecera").Rows.Add(row)
             Catch ex As Exception
-
+                MsgBox(ex.ToString)
+                ds.Clear()
             Finally
                 dr.Close()
                 ser.Cerrar(sqlc)

@@ -43,9 +43,9 @@ Public Class InformesTests
 
     ''' <summary>
     ''' Corre el informe cerrando las cajas de mensaje que abra (así muestra Informes sus errores);
-    ''' falla si abrió alguna.
+    ''' falla si abrió otro número que avisos.
     ''' </summary>
-    Private Shared Function SinAvisos(ByVal llamada As Func(Of DataSet)) As DataSet
+    Private Shared Function SinAvisos(ByVal llamada As Func(Of DataSet), Optional ByVal avisos As Integer = 0) As DataSet
         Dim textos As New List(Of String)
         Dim reloj As New Timer With {.Interval = 200}
         AddHandler reloj.Tick,
@@ -60,7 +60,7 @@ Public Class InformesTests
         reloj.Start()
         Try
             Dim ds As DataSet = llamada()
-            Assert.Empty(textos)
+            Assert.Equal(avisos, textos.Count)
             Return ds
         Finally
             reloj.Stop()
@@ -217,6 +217,8 @@ Public Class InformesTests
         Dim c As DataRow = ds.Tables("Cabecera").Rows(0)
         Assert.Equal({"CASA MATRIZ", "DEPOSITO", "15/03/2024", "REPOSICION"}, {c("Campo4"), c("Campo5"), c("Campo3"), c("Campo2")})
         Assert.Equal(31D, CDec(c("Numero7")))
+        ' La nota de remisión que no puede leer el depósito sin dirección muestra el error y sale vacía.
+        Assert.Equal(0, SinAvisos(Function() informe.ImpNotaRemisión(k, 0, 0, 0, 0), 1).Tables("Detalle").Rows.Count)
 
         ' Una etiqueta con su código de barras por unidad.
         Dim productos As New DataTable
