@@ -48,6 +48,15 @@ Public Class Cobranzas
         Try
             If detcobranza IsNot Nothing Then
 
+                porcendescuento = porcendescuento.Replace(".", "")
+                porcendescuento = porcendescuento.Replace(",", ".")
+
+                cotizacion1 = cotizacion1.Replace(".", "")
+                cotizacion1 = cotizacion1.Replace(",", ".")
+
+                cotizacion2 = cotizacion2.Replace(".", "")
+                cotizacion2 = cotizacion2.Replace(",", ".")
+
                 For i As Integer = 0 To detcobranza.Rows.Count - 1
 
                     codProducto = detcobranza.Rows(i)("CODCOMPROBANTE")
@@ -70,15 +79,6 @@ Public Class Cobranzas
                         fechaVcto = detcobranza.Rows(i)("FECHAVENTA")
                         numventa = detcobranza.Rows(i)("NRO")
                         codSucursal = detcobranza.Rows(i)("CODSUCURSAL")
-
-                        porcendescuento = porcendescuento.Replace(".", "")
-                        porcendescuento = porcendescuento.Replace(",", ".")
-
-                        cotizacion1 = cotizacion1.Replace(".", "")
-                        cotizacion1 = cotizacion1.Replace(",", ".")
-
-                        cotizacion2 = cotizacion2.Replace(".", "")
-                        cotizacion2 = cotizacion2.Replace(",", ".")
 
                         total_exenta = detcobranza.Rows(i)("TOTALEXENTO")
                         total_exenta = total_exenta.Replace(".", "")

@@ -452,8 +452,11 @@ Public Class DataPartsTests
             venta.Columns.Add(columna)
         Next
         venta.Rows.Add(Comprobante(), numero, 1, 1, 0, Moneda(), "15/03/2024", Suc, 0, 110000, 0, registro, 1, 110000, "15/04/2024")
+        venta.Rows.Add(Comprobante(), numero & "2", 1, 1, 0, Moneda(), "15/03/2024", Suc, 0, 110000, 0, registro, 1, 110000, "15/04/2024")
 
-        Assert.True(c.InsertarVenta(Usu, Emp, "1", "1", "0", "5", "1", venta, "1", ""))
+        Assert.True(c.InsertarVenta(Usu, Emp, "7.350,5", "1", "0", "5", "1", venta, "1", ""))
+        ' La cotización dada como texto se lee una vez para todas las ventas de la carga.
+        Assert.Equal({7350.5D, 7350.5D}, Tabla("SELECT COTIZACION1 FROM VENTAS WHERE NUMVENTA IN (@p0, @p1)", numero, numero & "2").Rows.Cast(Of DataRow).Select(Function(r) CDec(r(0))))
         Dim factura As DataRow = Tabla("SELECT CODVENTA, TOTALGRAVADA, TOTALIVA, PROMEDIOCOMISION FROM VENTAS WHERE NUMVENTA = @p0", numero).Rows(0)
         Assert.Equal(100000D, CDec(factura("TOTALGRAVADA")))
         Assert.Equal(10000D, CDec(factura("TOTALIVA")))
