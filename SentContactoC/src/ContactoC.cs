@@ -64,8 +64,8 @@ namespace SentContactoC
 			cnn = aBD.Abrir();
 			SqlCommand sqlCommand = cnn.CreateCommand();
 			// The next number comes from the current maximum plus one, read before the transaction
-			// opens; checked makes an overflow throw here. That number goes into NUMCONTACTO, not
-			// into CODNOMBRECONTACTO2.
+			// opens; checked makes an overflow throw here. That number keys the audit row, and
+			// NUMCONTACTO takes the caller's number.
 			long num = checked(sentFuncion.Maximo("CODNOMBRECONTACTO2", "NOMBRECONTACTO2") + 1);
 			// The current time is turned into text and parsed back with the es-PY culture, so the
 			// value sent in FECGRA follows that culture's date format.
@@ -78,8 +78,9 @@ namespace SentContactoC
 			{
 				sql = "";
 				sql = "";
-				sql = "INSERT INTO NOMBRECONTACTO2(NUMCONTACTO, DESNOMBRECONTACTO2, CODUSUARIO, CODEMPRESA, CODCARGO, CODCLIENTE, FECGRA) " + " VALUES ('" + num + "', @desnombrecontacto2, " + usugra + "," + codempresa + "," + codcargo + "," + codcliente + ",'" + strFecha + "')";
+				sql = "INSERT INTO NOMBRECONTACTO2(NUMCONTACTO, DESNOMBRECONTACTO2, CODUSUARIO, CODEMPRESA, CODCARGO, CODCLIENTE, FECGRA) " + " VALUES (@numcontacto, @desnombrecontacto2, " + usugra + "," + codempresa + "," + codcargo + "," + codcliente + ",'" + strFecha + "')";
 				sqlCommand.CommandText = sql;
+				sqlCommand.Parameters.AddWithValue("@numcontacto", numcontacto ?? "");
 				sqlCommand.Parameters.AddWithValue("@desnombrecontacto2", desnombrecontacto2 ?? "");
 				sqlCommand.ExecuteNonQuery();
 				// Parameters are cleared because the same command, still inside the transaction,

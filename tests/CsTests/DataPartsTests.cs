@@ -236,10 +236,13 @@ namespace CsTests
             long cargo = DatosPartes.Referencia("CARGOCONTACTO", "CODCARGO", "NUMCARGO, DESCARGO", "'1', 'GERENTE'");
             long cliente = DatosPartes.Cliente();
             string nombre = "CONTACTO " + DatosPartes.Unico();
-            Assert.True(p.Insertar("", nombre, (int)Usu, (int)Emp, (int)cargo, (int)cliente));
+            string num = DatosPartes.Unico();
+            long siguiente = DatosPartes.Codigo("SELECT ISNULL(MAX(CODNOMBRECONTACTO2), 0) + 1 FROM NOMBRECONTACTO2");
+            Assert.True(p.Insertar(num, nombre, (int)Usu, (int)Emp, (int)cargo, (int)cliente));
             DataRow alta = DatosPartes.Tabla("SELECT CODNOMBRECONTACTO2, NUMCONTACTO FROM NOMBRECONTACTO2 WHERE DESNOMBRECONTACTO2 = @p0", nombre).Rows[0];
             long codigo = Convert.ToInt64(alta["CODNOMBRECONTACTO2"]);
-            string num = Convert.ToString(alta["NUMCONTACTO"]).Trim();
+            // El contacto guarda el número que se le da; el alta se audita con el código siguiente.
+            Assert.Equal(num, Convert.ToString(alta["NUMCONTACTO"]).Trim());
             Assert.Contains(p.DsRecorrerCodigo(Emp).Tables[0].Rows.Cast<DataRow>(), r => Convert.ToInt64(r[0]) == codigo);
             DataRow fila = p.DsRecorrerDescripcion(codigo, Emp).Tables[0].Rows[0];
             Assert.Equal(nombre, fila["DESNOMBRECONTACTO2"]);
@@ -247,7 +250,8 @@ namespace CsTests
 
             Assert.True(p.Modificar((int)codigo, num, nombre + " B", (int)Usu, (int)Emp, (int)cargo, (int)cliente));
             Assert.Equal(nombre + " B", p.DsRecorrerDescripcion(codigo, Emp).Tables[0].Rows[0]["DESNOMBRECONTACTO2"]);
-            Assert.Equal(new[] { "1,0,0", "0,1,0" }, DatosPartes.Marcas(DatosPartes.Auditado("NombreContacto2", "Codigo = " + num)));
+            Assert.Equal(new[] { "1,0,0" }, DatosPartes.Marcas(DatosPartes.Auditado("NombreContacto2", "Codigo = " + siguiente)));
+            Assert.Equal(new[] { "0,1,0" }, DatosPartes.Marcas(DatosPartes.Auditado("NombreContacto2", "Codigo = " + num)));
 
             Assert.True(p.Eliminar1(codigo.ToString(), Emp, Usu));
             Assert.Equal(0, p.DsRecorrerDescripcion(codigo, Emp).Tables[0].Rows.Count);
