@@ -43,7 +43,7 @@ Public Class InformesTests
 
     ''' <summary>
     ''' Corre el informe cerrando las cajas de mensaje que abra (así muestra Informes sus errores);
-    ''' falla si abrió otro número que avisos.
+    ''' falla si no abrió tantas como avisos (ninguna, si no se dice).
     ''' </summary>
     Private Shared Function SinAvisos(ByVal llamada As Func(Of DataSet), Optional ByVal avisos As Integer = 0) As DataSet
         Dim textos As New List(Of String)
