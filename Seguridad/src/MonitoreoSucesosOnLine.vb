@@ -68,7 +68,11 @@ Public Class MonitoreoSucesosOnLine
         Try
             dtDetalle = velneLin.Monitoreo(Principal.EmpCodigo, Now.ToShortDateString, cnn)
         Catch ex As Exception
+            ' The timer waits while the error shows, so a query that keeps failing shows one box
+            ' at a time.
+            Timer1.Enabled = False
             MsgBox(ex.ToString)
+            Timer1.Enabled = True
         Finally
             ' The grid is rebound only when the row count differs from the previous tick. An equal
             ' count leaves the binding as it is and just reselects the last row, when there is one.
