@@ -68,8 +68,8 @@ Public Class MonitoreoSucesosOnLine
         Try
             dtDetalle = velneLin.Monitoreo(Principal.EmpCodigo, Now.ToShortDateString, cnn)
         Catch ex As Exception
-            ' The timer waits while the error shows, so a query that keeps failing shows one box
-            ' at a time.
+            ' The timer waits while the error shows, so a load that keeps failing (the connection
+            ' can't open) shows one box at a time.
             Timer1.Enabled = False
             MsgBox(ex.ToString)
             Timer1.Enabled = True
